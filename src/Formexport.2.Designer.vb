@@ -1,0 +1,63 @@
+Partial Class Formexport
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents pan_GAEB As System.Windows.Forms.Panel
+    Friend WithEvents L115 As System.Windows.Forms.CheckBox
+    Friend WithEvents T110 As TextBoxOwn
+    Friend WithEvents T109 As TextBoxOwn
+    Friend WithEvents T108 As TextBoxOwn
+    Friend WithEvents T106 As TextBoxOwn
+    Friend WithEvents T105 As TextBoxOwn
+    Friend WithEvents T104 As TextBoxOwn
+    Friend WithEvents T103 As TextBoxOwn
+    Friend WithEvents T102 As TextBoxOwn
+    Friend WithEvents L117 As System.Windows.Forms.CheckBox
+    Friend WithEvents L116 As System.Windows.Forms.CheckBox
+    Friend WithEvents L111 As System.Windows.Forms.CheckBox
+    Friend WithEvents L110 As System.Windows.Forms.CheckBox
+    Friend WithEvents L109 As System.Windows.Forms.CheckBox
+    Friend WithEvents L108 As System.Windows.Forms.CheckBox
+    Friend WithEvents L106 As System.Windows.Forms.CheckBox
+    Friend WithEvents L105 As System.Windows.Forms.CheckBox
+    Friend WithEvents L104 As System.Windows.Forms.CheckBox
+    Friend WithEvents L103 As System.Windows.Forms.CheckBox
+    Friend WithEvents L102 As System.Windows.Forms.CheckBox
+    Friend WithEvents L100 As System.Windows.Forms.Label
+
+    Friend WithEvents tab_DA11 As System.Windows.Forms.Button
+    Friend WithEvents tab_DA11s As System.Windows.Forms.Button
+    Friend WithEvents tab_DA12 As System.Windows.Forms.Button
+    Friend WithEvents tab_X31 As System.Windows.Forms.Button
+    Friend WithEvents tab_Excel As System.Windows.Forms.Button
+    Friend WithEvents tab_00 As System.Windows.Forms.Button
+    Friend WithEvents Aktiv As System.Windows.Forms.Panel
+    Friend WithEvents L118 As System.Windows.Forms.CheckBox
+    Friend WithEvents T100 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents B_Save As System.Windows.Forms.Button
+    Friend WithEvents B_Cancel As System.Windows.Forms.Button
+    Friend WithEvents pan_EXCEL As System.Windows.Forms.Panel
+    Friend WithEvents Blender As System.Windows.Forms.Panel
+    Friend WithEvents Info As System.Windows.Forms.Label
+    Friend WithEvents D_Save As System.Windows.Forms.Button
+    Friend WithEvents BlenderButton As System.Windows.Forms.Panel
+    Friend WithEvents T101 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents L101 As System.Windows.Forms.Label
+    Friend WithEvents VorlagenHG As System.Windows.Forms.Panel
+    Friend WithEvents Vorlagen As System.Windows.Forms.ListBox
+    Friend WithEvents I_AssemblyVersion As System.Windows.Forms.Label
+    Friend WithEvents tab_ONLV As System.Windows.Forms.Button
+    Friend WithEvents pan_ONORM As System.Windows.Forms.Panel
+    Friend WithEvents L200 As System.Windows.Forms.Label
+    Friend WithEvents VorlagenPfad As System.Windows.Forms.Label
+    Friend WithEvents T107 As TextBoxOwn
+    Friend WithEvents L107 As System.Windows.Forms.CheckBox
+    Friend WithEvents L112 As System.Windows.Forms.CheckBox
+    Friend WithEvents T113 As TextBoxOwn
+    Friend WithEvents L114 As System.Windows.Forms.CheckBox
+    Friend WithEvents L113 As System.Windows.Forms.CheckBox
+    Friend WithEvents L301 As System.Windows.Forms.Label
+    Friend WithEvents L300 As System.Windows.Forms.Label
+    Friend WithEvents L302 As System.Windows.Forms.PictureBox
+    Friend WithEvents Info1 As System.Windows.Forms.Label
+    Friend WithEvents Info2 As System.Windows.Forms.Label
+End Class
