@@ -11,10 +11,6 @@ Partial Friend Class FormImport
 #Region "  Variable Import "
 #End Region
 
-    Public Property nResult As String
-    Public Property Folder_Temp As String
-    Public Property LanguageAttribute As Object
-    Public Property ONORM_File As String
     ''' <summary>
     ''' Returns 1 on success. Returns -1 or -2 if a temporary file is missing, and -3, -4 or -5 for
     ''' the results 0, -1 and -2 of ONORMeinlesen. Returns -7 if any WBS or KEY value was collected,

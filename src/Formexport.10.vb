@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Data.OleDb
 Imports System.Environment
-Imports System.Enum
 Imports System.Text
 Imports System.Runtime.InteropServices
 Imports Microsoft.VisualBasic
@@ -249,25 +248,25 @@ Partial Friend Class Formexport
 			' The generator is started without arguments, so these entries must be written before
 			' it starts. They name the export file, template, output folder, attribute file and
 			' reference folder.
-			INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "Runtime", "")
-			INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autorun", s)
-			INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autovorlage", getName())
-			INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autopfad", Folder_TempOS)
-			INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autoprj", Folder_TempOS & "\Attributes.xml")
-			INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autoref", Folder_TempOS & "\Referenz")
+			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "Runtime", "")
+			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autorun", s)
+			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autovorlage", getName())
+			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autopfad", Folder_TempOS)
+			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autoprj", Folder_TempOS & "\Attributes.xml")
+			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autoref", Folder_TempOS & "\Referenz")
 
 			' DE maps to 1, FR to 3, and any other language to 2.
 			If LanguageID.ToLower = "DE".ToLower Then
-				INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "1")
+				INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "1")
 			ElseIf LanguageID.ToLower = "FR".ToLower Then
-				INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "3")
+				INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "3")
 			Else
-				INIansiDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "2")
+				INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "2")
 			End If
 
 			' Header values come from the csp.ini under LG_Prg, not the one just written to the
 			' temp folder.
-			Dim xmlCSP As New INIansi(LG_Prg & "\csp.ini")
+			Dim xmlCSP As New INIunicode(LG_Prg & "\csp.ini")
 			' q1 and q2 are parallel. Entry i pairs an output name with a key in the [Header]
 			' section, so both lists must keep the same length and order.
 			Dim q1 = Split("Name1|Name2|Street|City|Phone|Fax|Email|Web", "|", , CompareMethod.Text)

@@ -5,11 +5,6 @@ Partial Friend Class Formexport
     Inherits System.Windows.Forms.Form
 
     'Export GAEB allgemein ---
-    Public Property AVAattribute As Object
-    Public Property LanguageAttribute As Object
-    Public Property ProjectCode As String
-    Public Property ProjectTitle As String
-    Public Property dt As DataTable
 
     ''' <summary>
     ''' Returns the number of quantity records written. It returns 0 when none were written and -1

@@ -4,11 +4,6 @@ Partial Class Formexport
     Inherits System.Windows.Forms.Form
 
     'PROJECT TITLE Info
-    Public Property ProjectCode As String
-    Public Property ProjectTitle As String
-    Public Property AVAattribute
-    Public Property LanguageAttribute
-    Public Property dt As DataTable
 
     ''' <summary>
     ''' Builds the quantity takeoff document and saves it to nFile. Returns the number of takeoff

@@ -15,10 +15,10 @@ Partial Friend Class Formexport
             LG_Prg = ""
             LG_Data = ""
             If Not IO.File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.Windows) & "\syrora.ini") Then Exit Function
-            Dim Opath As String = INIansiDirect.DirectRead(Environment.GetFolderPath(Environment.SpecialFolder.Windows) & "\syrora.ini", "Listengenerator", "AppPath6", "", 1024)
+            Dim Opath As String = INIunicodeDirect.DirectRead(Environment.GetFolderPath(Environment.SpecialFolder.Windows) & "\syrora.ini", "Listengenerator", "AppPath6", "", 1024)
 
             If Not IO.File.Exists(Opath & "\csp.ini") Then Exit Function
-            Dim Ldata As String = INIansiDirect.DirectRead(Opath & "\csp.ini", "ListenGenerator", "Pfad", "", 1024)
+            Dim Ldata As String = INIunicodeDirect.DirectRead(Opath & "\csp.ini", "ListenGenerator", "Pfad", "", 1024)
             If Not IO.Directory.Exists(Ldata) Then Exit Function
 
 
@@ -37,7 +37,7 @@ Partial Friend Class Formexport
                 ' The 8-character serial becomes 4 characters, a dash and 4 characters, 9 in all.
                 ' The key it is checked against is stored per machine name.
                 gfg = Microsoft.VisualBasic.Left(Sn, 4) & "-" & Microsoft.VisualBasic.Right(Sn, 4)
-                hj = INIansiDirect.DirectRead(Opath & "\csp.ini", "ListenGenerator", "LizenzV6-" & Environment.MachineName.Trim, "", 1024)
+                hj = INIunicodeDirect.DirectRead(Opath & "\csp.ini", "ListenGenerator", "LizenzV6-" & Environment.MachineName.Trim, "", 1024)
 
                 If Len(hj) > 1 And Len(gfg) > 1 Then
                     Summe = 0
@@ -80,7 +80,7 @@ Partial Friend Class Formexport
                 Sn = Sn & Mid(MNr, 7, 1)
                 gfg = Sn
 
-                hj = INIansiDirect.DirectRead(Ldata & "\lizenz.ini", "Admin", "LizenzV6", "", 1024)
+                hj = INIunicodeDirect.DirectRead(Ldata & "\lizenz.ini", "Admin", "LizenzV6", "", 1024)
 
                 If Len(hj) > 1 And Len(gfg) > 1 Then
                     Summe = 0
