@@ -184,7 +184,7 @@ Partial Friend Class FormImport
                     Dim AVAdbTitle As DataTable = AVAdb.Select("[Type] <> 'Root' and [WBS] <> ''").CopyToDataTable
                     Dim Group_AVAdbTitle = From row In AVAdbTitle
                                          Group By KEY = (row("WBS").ToString) Into Group
-                                         Where Group.Count > 0
+                                         Where Group.Count > 1
                                          Select Group
                     For Each nRowG In Group_AVAdbTitle
                         For Each nRow In nRowG
@@ -202,7 +202,7 @@ Partial Friend Class FormImport
                     Dim AVAdbTitle1 As DataTable = AVAdb.Select("[KEY] <> ''").CopyToDataTable
                     Dim Group_AVAdbTitle1 = From row In AVAdbTitle1
                                             Group By KEY = (row("KEY").ToString) Into Group
-                                            Where Group.Count > 0
+                                            Where Group.Count > 1
                                             Select Group
                     For Each nRowG In Group_AVAdbTitle1
                         For Each nRow In nRowG
@@ -215,8 +215,8 @@ Partial Friend Class FormImport
                             End If
                         Next
                     Next
-                    ' Any collected WBS or KEY ends the import with -9 before Import.xml is
-                    ' written.
+                    ' Any WBS or KEY that occurs more than once ends the import with -9 before
+                    ' Import.xml is written.
                     If UniqueWBS <> "" OrElse UniqueKEY <> "" Then
                         GAEB2Datatable = -9
                         Exit Function

@@ -124,11 +124,11 @@ Partial Friend Class FormImport
                     Dim nImport As DataTable = AVAdb.Select("[Type] <> 'Root' and [WBS] <> ''").CopyToDataTable
                     Dim query0 = From t In nImport
                                  Group By WBS = t.Item("WBS").ToString Into g1 = Group
-                                 Where WBS.ToString <> ""
+                                 Where WBS.ToString <> "" AndAlso g1.Count > 1
                                  Select g1
                     For Each nGroup As IEnumerable(Of DataRow) In query0
                         For Each nRow As DataRow In nGroup
-                            ' Collects the distinct values, separated by CrLf. A value already
+                            ' Collects the values that occur more than once, separated by CrLf. A value already
                             ' found anywhere in the list, even inside a longer one, is not added
                             ' again.
                             If InStr(UniqueWBS, nRow.Item("WBS").ToString, CompareMethod.Text) = 0 Then
@@ -146,7 +146,7 @@ Partial Friend Class FormImport
                     Dim nKeyImport As DataTable = AVAdb.Select("[KEY] <> ''").CopyToDataTable
                     Dim query1 = From t In nKeyImport
                                  Group By KEY = t.Item("KEY").ToString Into g1 = Group
-                                 Where KEY.ToString <> ""
+                                 Where KEY.ToString <> "" AndAlso g1.Count > 1
                                  Select g1
                     For Each nGroup As IEnumerable(Of DataRow) In query1
                         For Each nRow As DataRow In nGroup
@@ -160,7 +160,7 @@ Partial Friend Class FormImport
                         Next
                     Next
 
-                    ' Any collected WBS or KEY stops the import before Import.xml is written.
+                    ' Any WBS or KEY that occurs more than once stops the import before Import.xml is written.
                     If UniqueWBS <> "" OrElse UniqueKEY <> "" Then ONORM2Datatable = -7 : Exit Function
 
                     With AVAdb
