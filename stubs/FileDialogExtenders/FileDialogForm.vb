@@ -28,14 +28,13 @@ Namespace FileDialogExtenders
 
         Public Sub New(ByVal nAddon As FileDialogControlBase)
             mAddon = nAddon
-            ClientSize = New Size(900, 500)
             StartPosition = FormStartPosition.CenterParent
             MinimizeBox = False
             ShowInTaskbar = False
             AcceptButton = mOkButton
             CancelButton = mCancelButton
 
-            Dim mTop As New Panel With {.Dock = DockStyle.Top, .Height = 26, .Padding = New Padding(4)}
+            Dim mTop As New Panel With {.Dock = DockStyle.Top, .Height = 32, .Padding = New Padding(4)}
             mTop.Controls.Add(mPathBox)
             mTop.Controls.Add(mUpButton)
             Dim mBottom As New Panel With {.Dock = DockStyle.Bottom, .Height = 38}
@@ -47,9 +46,12 @@ Namespace FileDialogExtenders
             Controls.Add(mFolderList)
             Controls.Add(mTop)
             Controls.Add(mBottom)
+            ' The lists keep at least 525 by 300 pixels beside or above the add-on.
             If mAddon.FileDlgStartLocation = AddonWindowLocation.Bottom Then
+                ClientSize = New Size(Math.Max(525, mAddon.Width), 300 + mAddon.Height)
                 mAddon.Dock = DockStyle.Bottom
             Else
+                ClientSize = New Size(525 + mAddon.Width, Math.Max(500, mAddon.Height))
                 mAddon.Dock = DockStyle.Right
             End If
             Controls.Add(mAddon)
