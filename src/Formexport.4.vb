@@ -351,9 +351,9 @@ Partial Friend Class Formexport
             End If
         End If
 
-        ' Saved for every tab, ONLV and Excel included, under the common key rather than the
-        ' per-language subkey.
-        Call SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastTab", nButton.Text)
+        ' Saved for every tab, ONLV and Excel included, as the button name without "tab_" that
+        ' the load looks up, under the common key rather than the per-language subkey.
+        Call SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastTab", Me.Aktiv.Tag)
         ReadInfos = False
     End Sub
     ''' <summary>
