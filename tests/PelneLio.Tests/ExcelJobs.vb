@@ -1,0 +1,102 @@
+Imports System.IO
+Imports System.Threading
+Imports System.Xml
+Imports syrora.PelneLio
+Imports Xunit
+
+Public Class ExcelJobs
+
+    ''' <summary>
+    ''' Puts a recorder named excel.exe first on PATH; it writes the path it was asked to open.
+    ''' </summary>
+    Private Function RecordExcel() As String
+        Dim folder As String = Gui.NewTempFolder
+        Dim record As String = Path.Combine(folder, "opened.txt")
+        File.WriteAllText(Path.Combine(folder, "excel.exe"), "#!/bin/sh" & vbLf & "echo ""$1"" > '" & record & "'" & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(folder, "excel.exe")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", folder & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Return record
+    End Function
+
+    Private Function Opened(ByVal record As String) As String
+        For i = 1 To 50
+            If File.Exists(record) AndAlso File.ReadAllText(record) <> "" Then Return File.ReadAllText(record).Trim
+            Thread.Sleep(100)
+        Next
+        Return ""
+    End Function
+
+    Private Function Rows(ByVal file As String) As List(Of String())
+        Dim xDoc As New XmlDocument
+        xDoc.Load(file)
+        Dim ns As New XmlNamespaceManager(xDoc.NameTable)
+        ns.AddNamespace("ss", "urn:schemas-microsoft-com:office:spreadsheet")
+        Return xDoc.SelectNodes("//ss:Row", ns).Cast(Of XmlNode).Select(
+            Function(r) r.SelectNodes("ss:Cell", ns).Cast(Of XmlNode).Select(Function(c) c.SelectSingleNode("ss:Data/@ss:Type", ns)?.Value & ":" & c.InnerText).ToArray).ToList
+    End Function
+
+    <Fact>
+    Public Sub ExcelTabSavesTheReportAndOpensIt()
+        Dim record = RecordExcel()
+        Dim table As New DataTable
+        table.Columns.Add("ObjGID", GetType(Guid))
+        table.Columns.Add("ID", GetType(Integer))
+        table.Columns.Add("Qnt", GetType(Double))
+        table.Columns.Add("Label", GetType(String))
+        table.Columns.Add("Structure", GetType(Integer))
+        Dim gid = Guid.NewGuid
+        table.Rows.Add(gid, 7, 2.5, "A", 3)
+        table.Rows.Add(Guid.NewGuid, 8, 1, "B", 3)
+        Dim form = New ExportJobs().OpenExport(table:=table)
+        Dim messages As List(Of String)
+        Try
+            form.tab_Excel.PerformClick()
+            messages = Gui.Run(AddressOf form.bSaveToDo)
+        Finally
+            form.Close()
+        End Try
+
+        Assert.Empty(messages)
+        Dim report As String = Path.Combine(form.Folder_Temp, "Report.xml")
+        Assert.Equal(form.Folder_Temp & "\Report.xml", Opened(record))
+        Dim cells = Rows(report)
+        Assert.Equal({"String:ID", "String:ItemID", "String:Qnt", "String:Label", "String:Structure"}, cells(0))
+        Assert.Equal({"String:" & gid.ToString, "Number:7", "Number:2.5", "String:A", "Number:3"}, cells(1))
+        Assert.Equal(3, cells.Count)
+
+        table.Rows.Clear()
+        form = New ExportJobs().OpenExport(table:=table)
+        Try
+            form.tab_Excel.PerformClick()
+            messages = Gui.Run(AddressOf form.bSaveToDo)
+        Finally
+            form.Close()
+        End Try
+        Assert.Equal({Gui.Texts()(75)}, messages)
+        Assert.False(File.Exists(Path.Combine(form.Folder_Temp, "Report.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub QuantitiesWithoutLabelsGiveTheErrorList()
+        Dim record = RecordExcel()
+        Dim errors As New Dictionary(Of String, String) From {
+            {"q1", "A" & vbTab & "Wand" & vbTab & "6" & vbTab & "Plan A" & vbTab & "kein Label"},
+            {"q2", "B" & vbTab & "Decke" & vbTab & "2,5" & vbTab & "Plan B" & vbTab & "kein Label"}}
+        Dim form = New ExportJobs().OpenExport(errors)
+        Dim cells As List(Of String())
+        Try
+            Assert.Equal(Color.Red, form.Info3.ForeColor)
+            Assert.True(form.B_Disser.Visible)
+            form.B_Disser.PerformClick()
+            cells = Rows(Opened(record))
+        Finally
+            form.Close()
+        End Try
+
+        Dim texts = Gui.Texts()
+        Assert.Equal({123, 124, 125, 126, 127}.Select(Function(i) "String:" & texts(i)), cells(0))
+        Assert.Equal({"String:B", "String:Decke", "String:2,5", "String:Plan B", "String:kein Label"}, cells(2))
+        Assert.Equal(3, cells.Count)
+    End Sub
+
+End Class
