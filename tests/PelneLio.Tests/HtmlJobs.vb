@@ -1,0 +1,26 @@
+Imports System.IO
+Imports syrora.PelneLio
+Imports Xunit
+
+Public Class HtmlJobs
+
+    Private Shared ReadOnly Examples As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(HtmlJobs).Assembly.Location), "..", "..", "..", "..", "..", "examples"))
+
+    <Fact>
+    Public Sub LongTextBecomesHtmlWithItsImageAsFile()
+        Dim importFile As String = Nothing
+        ImportJobs.Import(Path.Combine(Examples, "sample.x83"), importFile)
+        Dim row = ImportJobs.ImportRows(importFile).Select("[KEY] = 'ITEM-01-01-0020'")(0)
+        Call New INIRegistry().CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", "HTML_FontFace", "Verdana")
+        Dim folder As String = Gui.NewTempFolder
+
+        Dim html As String = New MuMfunction().Convert_TextLongXML2HTML(row("TextLongXML").ToString, "ITEM-01-01-0020", folder)
+
+        Dim image As String = Directory.GetFiles(folder).Single
+        Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, File.ReadAllBytes(image).Take(4).ToArray)
+        Assert.Contains("src=""" & (folder & "\imgITEM-01-01-0020_001.png").ToLower & """", html)
+        Assert.DoesNotContain("base64", html)
+        Assert.Contains("font-family: Verdana", html)
+    End Sub
+
+End Class
