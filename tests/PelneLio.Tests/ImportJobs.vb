@@ -92,4 +92,31 @@ Public Class ImportJobs
         Assert.Equal("", result)
     End Sub
 
+    <Fact>
+    Public Sub OnormTenderBecomesImportXmlWithItsGraphic()
+        Dim result As String = Nothing
+        Assert.Empty(Import(Path.Combine(Examples, "sample.onlv"), result))
+        Dim rows = ImportRows(result)
+        Assert.Equal("Root", rows.Rows(0)("Type"))
+        Assert.Equal(14, rows.Rows.Count)
+        Dim item = rows.Select("[WBS] = '01.01.01A'")(0)
+        Assert.Equal("m3", item("UnitType"))
+        Assert.Equal(12.5, CDbl(item("UnitPrice")))
+        Assert.Matches("<image Encoding=""base64""[^>]*>iVBOR", item("TextLongXML").ToString)
+        Assert.Equal(5, rows.Select("[Type] = 'Title'").Length)
+        Assert.Equal("ONORM", New INIRegistry().QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastType", ""))
+    End Sub
+
+    <Fact>
+    Public Sub OnormDuplicatesAreNamed()
+        Dim file = Path.Combine(Gui.NewTempFolder, "tender.onlv")
+        IO.File.WriteAllText(file, IO.File.ReadAllText(Path.Combine(Examples, "sample.onlv")).Replace("ftnr=""B""", "ftnr=""A"""))
+        Dim result As String = Nothing
+        Dim messages = Import(file, result)
+        Assert.Single(messages)
+        Assert.StartsWith(Gui.Texts()(20), messages(0))
+        Assert.EndsWith(Gui.Texts()(41) & vbCrLf & "01.01.01A", messages(0))
+        Assert.Equal("", result)
+    End Sub
+
 End Class
