@@ -132,7 +132,7 @@ Partial Friend Class Formexport
         End If
         ' The folder is remembered per format, e.g. C:\Proj\bill.d11 stores C:\Proj. It is saved
         ' before the export runs, so it is kept even if the export fails.
-        SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, Strings.Left(myFiles, InStrRev(myFiles, "\", -1, CompareMethod.Text) - 1))
+        SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, Path.GetDirectoryName(myFiles))
 
 
         Dim value As Integer

@@ -7,18 +7,19 @@ Imports Xunit
 Public Class ExcelJobs
 
     ''' <summary>
-    ''' Puts a recorder named excel.exe first on PATH; it writes the path it was asked to open.
+    ''' Puts a recorder under the program's name first on PATH; it writes the path it was asked to
+    ''' open.
     ''' </summary>
-    Private Function RecordExcel() As String
+    Friend Shared Function RecordProgram(ByVal program As String) As String
         Dim folder As String = Gui.NewTempFolder
         Dim record As String = Path.Combine(folder, "opened.txt")
-        File.WriteAllText(Path.Combine(folder, "excel.exe"), "#!/bin/sh" & vbLf & "echo ""$1"" > '" & record & "'" & vbLf)
-        Process.Start("chmod", "+x " & Path.Combine(folder, "excel.exe")).WaitForExit()
+        File.WriteAllText(Path.Combine(folder, program), "#!/bin/sh" & vbLf & "printf '%s\n' ""$1"" > '" & record & "'" & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(folder, program)).WaitForExit()
         Environment.SetEnvironmentVariable("PATH", folder & ":" & Environment.GetEnvironmentVariable("PATH"))
         Return record
     End Function
 
-    Private Function Opened(ByVal record As String) As String
+    Friend Shared Function Opened(ByVal record As String) As String
         For i = 1 To 50
             If File.Exists(record) AndAlso File.ReadAllText(record) <> "" Then Return File.ReadAllText(record).Trim
             Thread.Sleep(100)
@@ -37,7 +38,7 @@ Public Class ExcelJobs
 
     <Fact>
     Public Sub ExcelTabSavesTheReportAndOpensIt()
-        Dim record = RecordExcel()
+        Dim record = RecordProgram("excel.exe")
         Dim table As New DataTable
         table.Columns.Add("ObjGID", GetType(Guid))
         table.Columns.Add("ID", GetType(Integer))
@@ -78,7 +79,7 @@ Public Class ExcelJobs
 
     <Fact>
     Public Sub QuantitiesWithoutLabelsGiveTheErrorList()
-        Dim record = RecordExcel()
+        Dim record = RecordProgram("excel.exe")
         Dim errors As New Dictionary(Of String, String) From {
             {"q1", "A" & vbTab & "Wand" & vbTab & "6" & vbTab & "Plan A" & vbTab & "kein Label"},
             {"q2", "B" & vbTab & "Decke" & vbTab & "2,5" & vbTab & "Plan B" & vbTab & "kein Label"}}

@@ -186,4 +186,28 @@ Public Class ExportJobs
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SaveAsWritesTheChosenFileRemembersItsFolderAndOpensIt()
+        Dim record As String = ExcelJobs.RecordProgram("iexplore.exe")
+        Dim folder As String = Gui.NewTempFolder
+        Dim form = OpenExport()
+        Try
+            form.tab_X31.PerformClick()
+            Gui.Run(Sub() form.cMenu_Click(New ToolStripMenuItem With {.Tag = 4}, EventArgs.Empty),
+                    Sub(f)
+                        If f Is form Then Return
+                        Dim fileName = f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.GetType Is GetType(ComboBox))
+                        fileName.Text = Path.Combine(folder, "bill")
+                        CType(f.AcceptButton, Button).PerformClick()
+                    End Sub)
+        Finally
+            form.Close()
+        End Try
+        Dim xDoc As New XmlDocument
+        xDoc.Load(Path.Combine(folder, "bill.x31"))
+        Assert.Equal("GAEB", xDoc.DocumentElement.Name)
+        Assert.Equal(form.Folder_Temp & "\tmp.xml", ExcelJobs.Opened(record))
+        Assert.Equal(folder, New INIRegistry().QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", "X31", ""))
+    End Sub
+
 End Class
