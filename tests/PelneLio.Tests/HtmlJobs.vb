@@ -15,6 +15,7 @@ Public Class HtmlJobs
         Dim folder As String = Gui.NewTempFolder
 
         Dim html As String = New MuMfunction().Convert_TextLongXML2HTML(row("TextLongXML").ToString, "ITEM-01-01-0020", folder)
+        Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ValvoZa\QTO", True).DeleteValue("HTML_FontFace")
 
         Dim image As String = Directory.GetFiles(folder).Single
         Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, File.ReadAllBytes(image).Take(4).ToArray)
