@@ -36,45 +36,43 @@ Public Class ExcelJobs
             Function(r) r.SelectNodes("ss:Cell", ns).Cast(Of XmlNode).Select(Function(c) c.SelectSingleNode("ss:Data/@ss:Type", ns)?.Value & ":" & c.InnerText).ToArray).ToList
     End Function
 
+    ''' <summary>Saves the table on the Excel tab; gives the messages shown and the temp folder.</summary>
+    Private Function SaveOnExcelTab(ByVal table As DataTable, ByRef folder As String) As List(Of String)
+        Dim form = New ExportJobs().OpenExport(table:=table)
+        Try
+            form.tab_Excel.PerformClick()
+            Return Gui.Run(AddressOf form.bSaveToDo)
+        Finally
+            folder = form.Folder_Temp
+            form.Close()
+        End Try
+    End Function
+
     <Fact>
     Public Sub ExcelTabSavesTheReportAndOpensIt()
         Dim record = RecordProgram("excel.exe")
         Dim table As New DataTable
         table.Columns.Add("ObjGID", GetType(Guid))
+        table.Columns.Add("ObjParentGID", GetType(Guid))
         table.Columns.Add("ID", GetType(Integer))
         table.Columns.Add("Qnt", GetType(Double))
         table.Columns.Add("Label", GetType(String))
         table.Columns.Add("Structure", GetType(Integer))
         Dim gid = Guid.NewGuid
-        table.Rows.Add(gid, 7, 2.5, "A", 3)
-        table.Rows.Add(Guid.NewGuid, 8, 1, "B", 3)
-        Dim form = New ExportJobs().OpenExport(table:=table)
-        Dim messages As List(Of String)
-        Try
-            form.tab_Excel.PerformClick()
-            messages = Gui.Run(AddressOf form.bSaveToDo)
-        Finally
-            form.Close()
-        End Try
+        table.Rows.Add(gid, Guid.Empty, 7, 2.5, "A", 3)
+        table.Rows.Add(Guid.NewGuid, gid, 8, 1, "B", 3)
+        Dim folder As String = Nothing
 
-        Assert.Empty(messages)
-        Dim report As String = Path.Combine(form.Folder_Temp, "Report.xml")
-        Assert.Equal(form.Folder_Temp & "\Report.xml", Opened(record))
-        Dim cells = Rows(report)
-        Assert.Equal({"String:ID", "String:ItemID", "String:Qnt", "String:Label", "String:Structure"}, cells(0))
-        Assert.Equal({"String:" & gid.ToString, "Number:7", "Number:2.5", "String:A", "Number:3"}, cells(1))
+        Assert.Empty(SaveOnExcelTab(table, folder))
+        Assert.Equal(folder & "\Report.xml", Opened(record))
+        Dim cells = Rows(Path.Combine(folder, "Report.xml"))
+        Assert.Equal({"String:ID", "String:ParentID", "String:ItemID", "String:Qnt", "String:Label", "String:Structure"}, cells(0))
+        Assert.Equal({"String:" & gid.ToString, "String:" & Guid.Empty.ToString, "Number:7", "Number:2.5", "String:A", "Number:3"}, cells(1))
         Assert.Equal(3, cells.Count)
 
         table.Rows.Clear()
-        form = New ExportJobs().OpenExport(table:=table)
-        Try
-            form.tab_Excel.PerformClick()
-            messages = Gui.Run(AddressOf form.bSaveToDo)
-        Finally
-            form.Close()
-        End Try
-        Assert.Equal({Gui.Texts()(75)}, messages)
-        Assert.False(File.Exists(Path.Combine(form.Folder_Temp, "Report.xml")))
+        Assert.Equal({Gui.Texts()(75)}, SaveOnExcelTab(table, folder))
+        Assert.False(File.Exists(Path.Combine(folder, "Report.xml")))
     End Sub
 
     <Fact>
