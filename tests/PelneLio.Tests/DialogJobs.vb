@@ -4,8 +4,6 @@ Imports Xunit
 
 Public Class DialogJobs
 
-    Private Shared ReadOnly Examples As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(DialogJobs).Assembly.Location), "..", "..", "..", "..", "..", "examples"))
-
     Private Shared Function AllControls(ByVal parent As Control) As List(Of Control)
         Dim found As New List(Of Control) From {parent}
         For Each child As Control In parent.Controls
@@ -17,8 +15,8 @@ Public Class DialogJobs
     <Fact>
     Public Sub PreviewReadsTheChosenFileAndOnlyThenAllowsOk()
         Dim folder As String = Gui.NewTempFolder
-        File.Copy(Path.Combine(Examples, "sample.x83"), Path.Combine(folder, "sample.x83"))
-        File.Copy(Path.Combine(Examples, "sample.onlv"), Path.Combine(folder, "sample.onlv"))
+        File.Copy(Path.Combine(Gui.Examples, "sample.x83"), Path.Combine(folder, "sample.x83"))
+        File.Copy(Path.Combine(Gui.Examples, "sample.onlv"), Path.Combine(folder, "sample.onlv"))
         File.WriteAllText(Path.Combine(folder, "broken.x83"), "<GAEB><Award>")
         Dim preview As New MyOpenFileDialogControl(folder, Gui.Texts, "1.0", False, "", "")
         Dim seen As New List(Of String)

@@ -7,6 +7,9 @@ Imports System.Reflection
 ''' </summary>
 Module Gui
 
+    ''' <summary>The repository's examples folder, with the sample tenders and quantities.</summary>
+    Friend ReadOnly Examples As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Gui).Assembly.Location), "..", "..", "..", "..", "..", "examples"))
+
     Function Run(ByVal action As Action, Optional ByVal onForm As Action(Of Form) = Nothing) As List(Of String)
         Dim messages As New List(Of String)
         Using timer As New Timer With {.Interval = 300}

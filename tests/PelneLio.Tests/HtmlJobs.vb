@@ -4,12 +4,10 @@ Imports Xunit
 
 Public Class HtmlJobs
 
-    Private Shared ReadOnly Examples As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(HtmlJobs).Assembly.Location), "..", "..", "..", "..", "..", "examples"))
-
     <Fact>
     Public Sub LongTextBecomesHtmlWithItsImageAsFile()
         Dim importFile As String = Nothing
-        ImportJobs.Import(Path.Combine(Examples, "sample.x83"), importFile)
+        ImportJobs.Import(Path.Combine(Gui.Examples, "sample.x83"), importFile)
         Dim row = ImportJobs.ImportRows(importFile).Select("[KEY] = 'ITEM-01-01-0020'")(0)
         Call New INIRegistry().CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", "HTML_FontFace", "Verdana")
         Dim folder As String = Gui.NewTempFolder

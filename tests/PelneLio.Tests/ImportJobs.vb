@@ -5,8 +5,6 @@ Imports Xunit
 
 Public Class ImportJobs
 
-    Private Shared ReadOnly Examples As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(ImportJobs).Assembly.Location), "..", "..", "..", "..", "..", "examples"))
-
     ''' <summary>Runs FormImport as the start does; returns its nResult and the messages shown.</summary>
     Friend Shared Function Import(ByVal file As String, ByRef result As String) As List(Of String)
         Dim form As New FormImport With {.Folder_Temp = Gui.NewTempFolder, .LanguageAttribute = Gui.Texts, .LanguageID = "DE",
@@ -26,7 +24,7 @@ Public Class ImportJobs
     ''' <summary>The sample tender, changed by edit and saved as a new file.</summary>
     Private Function Tender(ByVal edit As Action(Of XmlDocument)) As String
         Dim xDoc As New XmlDocument
-        xDoc.Load(Path.Combine(Examples, "sample.x83"))
+        xDoc.Load(Path.Combine(Gui.Examples, "sample.x83"))
         edit(xDoc)
         Dim file As String = Path.Combine(Gui.NewTempFolder, "tender.x83")
         xDoc.Save(file)
@@ -40,7 +38,7 @@ Public Class ImportJobs
     <Fact>
     Public Sub GaebTenderBecomesImportXml()
         Dim result As String = Nothing
-        Assert.Empty(Import(Path.Combine(Examples, "sample.x83"), result))
+        Assert.Empty(Import(Path.Combine(Gui.Examples, "sample.x83"), result))
         Assert.EndsWith("Import.xml", result)
         Dim rows = ImportRows(result)
         Assert.Equal("Root", rows.Rows(0)("Type"))
@@ -95,7 +93,7 @@ Public Class ImportJobs
     <Fact>
     Public Sub OnormTenderBecomesImportXmlWithItsGraphic()
         Dim result As String = Nothing
-        Assert.Empty(Import(Path.Combine(Examples, "sample.onlv"), result))
+        Assert.Empty(Import(Path.Combine(Gui.Examples, "sample.onlv"), result))
         Dim rows = ImportRows(result)
         Assert.Equal("Root", rows.Rows(0)("Type"))
         Assert.Equal(14, rows.Rows.Count)
@@ -110,7 +108,7 @@ Public Class ImportJobs
     <Fact>
     Public Sub OnormDuplicatesAreNamed()
         Dim file = Path.Combine(Gui.NewTempFolder, "tender.onlv")
-        IO.File.WriteAllText(file, IO.File.ReadAllText(Path.Combine(Examples, "sample.onlv")).Replace("ftnr=""B""", "ftnr=""A"""))
+        IO.File.WriteAllText(file, IO.File.ReadAllText(Path.Combine(Gui.Examples, "sample.onlv")).Replace("ftnr=""B""", "ftnr=""A"""))
         Dim result As String = Nothing
         Dim messages = Import(file, result)
         Assert.Single(messages)

@@ -4,12 +4,10 @@ Imports Xunit
 
 Public Class StartJobs
 
-    Private Shared ReadOnly Examples As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(StartJobs).Assembly.Location), "..", "..", "..", "..", "..", "examples"))
-
     ''' <summary>A folder holding only the sample tender, set as the last import folder.</summary>
     Private Function TenderFolder() As String
         Dim folder As String = Gui.NewTempFolder
-        File.Copy(Path.Combine(Examples, "sample.x83"), Path.Combine(folder, "sample.x83"))
+        File.Copy(Path.Combine(Gui.Examples, "sample.x83"), Path.Combine(folder, "sample.x83"))
         Call New INIRegistry().CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastDirectory", folder)
         Return folder
     End Function
@@ -48,11 +46,11 @@ Public Class StartJobs
     Public Sub ExportLoadsTheTableAndTheTenderAttributes()
         TenderFolder()
         Dim importFile As String = Nothing
-        ImportJobs.Import(Path.Combine(Examples, "sample.x83"), importFile)
+        ImportJobs.Import(Path.Combine(Gui.Examples, "sample.x83"), importFile)
         Dim root = ImportJobs.ImportRows(importFile).Rows(0)("TextLongXML").ToString
         Dim shown As Formexport = Nothing
         Dim attributes As String() = Nothing
-        Gui.Run(Sub() Call New PlugIn().Export(-1, -1, -1, -1, Gui.NewTempFolder, "DE", Path.Combine(Examples, "quantities.xml"), "P-001", "Musterhaus", root, Nothing),
+        Gui.Run(Sub() Call New PlugIn().Export(-1, -1, -1, -1, Gui.NewTempFolder, "DE", Path.Combine(Gui.Examples, "quantities.xml"), "P-001", "Musterhaus", root, Nothing),
                 Sub(f)
                     shown = f
                     attributes = shown.AVAattribute
