@@ -256,12 +256,10 @@ Partial Friend Class Formexport
                         strg &= " "                                             'digit 28 Satzkennzeichen
                         strg &= New String(" ", 12)                             'digit 29-40 Bemerkung Preisstelle
                         strg &= "091"                                           'digit 41-43 Leistungsnachweistexte
-                        ' The quantity is taken from the item row, not the detail row, so every
-                        ' detail row of an item carries the same item quantity.
                         If L116.Checked Then
-                            s = Replace(Format(r.Item("Qnt"), "###0.000").ToString, NumbDecimalSep, ".", 1, -1, CompareMethod.Text)
+                            s = Replace(Format(rSumme.Item("Qnt"), "###0.000").ToString, NumbDecimalSep, ".", 1, -1, CompareMethod.Text)
                         Else
-                            s = Format(r.Item("Qnt"), "###0.000").ToString
+                            s = Format(rSumme.Item("Qnt"), "###0.000").ToString
                         End If
                         strg &= s & "=" & New String(" ", 12 - s.Length)        'digit 44-55 Vorkommastellen
                         strg &= New String(" ", 13)                             'digit 56-68 Nachkommastellen 

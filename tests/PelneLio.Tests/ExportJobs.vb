@@ -121,6 +121,10 @@ Public Class ExportJobs
         Assert.StartsWith("00", lines(0))
         Assert.Contains(lines, Function(l) l.StartsWith("1201"))
         Assert.StartsWith("99", lines.Last)
+        Dim item = lines.Where(Function(l) l.StartsWith("122001020010") AndAlso l(18) = " ").ToArray
+        Assert.Equal(2, item.Length)
+        Assert.Contains("6.000=", item(0))
+        Assert.Contains("2.250=", item(1))
     End Sub
 
     <Fact>
