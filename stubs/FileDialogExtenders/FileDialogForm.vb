@@ -57,6 +57,8 @@ Namespace FileDialogExtenders
             Controls.Add(mAddon)
 
             AddHandler mPathBox.KeyDown, AddressOf PathBox_KeyDown
+            ' Enter in the path box is the box's own key, not the form's AcceptButton.
+            AddHandler mPathBox.PreviewKeyDown, Sub(sender, e) e.IsInputKey = e.IsInputKey OrElse e.KeyCode = Keys.Enter
             AddHandler mUpButton.Click, AddressOf UpButton_Click
             AddHandler mFolderList.DoubleClick, AddressOf FolderList_DoubleClick
             AddHandler mFileList.SelectedIndexChanged, AddressOf FileList_SelectedIndexChanged
