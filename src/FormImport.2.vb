@@ -178,10 +178,10 @@ Partial Friend Class FormImport
 
                     Info.Text = LanguageAttribute(62).ToString
 
-                    ' CopyToDataTable throws when no row matches, so a tender without any WBS or
-                    ' without any KEY ends in the Catch and returns 0. The root row is excluded
-                    ' here by its Type and below by its empty KEY.
-                    Dim AVAdbTitle As DataTable = AVAdb.Select("[Type] <> 'Root' and [WBS] <> ''").CopyToDataTable
+                    ' The selected rows are grouped as they are, so a tender without any WBS or
+                    ' without any KEY finds no duplicates. The root row is excluded here by its
+                    ' Type and below by its empty KEY.
+                    Dim AVAdbTitle As DataRow() = AVAdb.Select("[Type] <> 'Root' and [WBS] <> ''")
                     Dim Group_AVAdbTitle = From row In AVAdbTitle
                                          Group By KEY = (row("WBS").ToString) Into Group
                                          Where Group.Count > 1
@@ -189,8 +189,8 @@ Partial Friend Class FormImport
                     For Each nRowG In Group_AVAdbTitle
                         For Each nRow In nRowG
                             ' A value is appended only when a case-insensitive text search over
-                            ' the CrLf-joined list does not find it.
-                            If InStr(UniqueWBS, nRow("WBS").ToString, vbTextCompare) = 0 Then
+                            ' the CrLf-joined list does not find it as a whole line.
+                            If InStr(vbCrLf + UniqueWBS + vbCrLf, vbCrLf + nRow("WBS").ToString + vbCrLf, vbTextCompare) = 0 Then
                                 If UniqueWBS = "" Then
                                     UniqueWBS = nRow("WBS").ToString
                                 Else
@@ -199,14 +199,14 @@ Partial Friend Class FormImport
                             End If
                         Next
                     Next
-                    Dim AVAdbTitle1 As DataTable = AVAdb.Select("[KEY] <> ''").CopyToDataTable
+                    Dim AVAdbTitle1 As DataRow() = AVAdb.Select("[KEY] <> ''")
                     Dim Group_AVAdbTitle1 = From row In AVAdbTitle1
                                             Group By KEY = (row("KEY").ToString) Into Group
                                             Where Group.Count > 1
                                             Select Group
                     For Each nRowG In Group_AVAdbTitle1
                         For Each nRow In nRowG
-                            If InStr(UniqueKEY, nRow("KEY").ToString, vbTextCompare) = 0 Then
+                            If InStr(vbCrLf + UniqueKEY + vbCrLf, vbCrLf + nRow("KEY").ToString + vbCrLf, vbTextCompare) = 0 Then
                                 If UniqueKEY = "" Then
                                     UniqueKEY = nRow("KEY").ToString
                                 Else

@@ -8,7 +8,7 @@ Partial Friend Class FormImport
     ''' <summary>
     ''' Walks nNode's children depth first and adds one row per Remark, PerfDescr, PerfDescr
     ''' Description, BoQCtgy, Item or MarkupItem. Returns False if an exception ends this level's
-    ''' loop. Rows added before the failure stay in AVAdb.
+    ''' loop or a nested level. Rows added before the failure stay in AVAdb.
     ''' </summary>
     Private Function GAEBdata(ByVal nNode As Xml.XmlNode) As Boolean
         Dim Result As Boolean = False
@@ -306,10 +306,10 @@ Partial Friend Class FormImport
                 End If
 
                 'Z.B Text, BoQInfo, ProjectInfo,... überspringen 
-                If Node_XML.HasChildNodes Then Call GAEBdata(Node_XML)
+                If Node_XML.HasChildNodes AndAlso Not GAEBdata(Node_XML) Then Return False
             Next
 
-            ' Only reflects this level's loop. The recursive calls' results are not checked here.
+            ' Reflects this level's loop and every recursive call below it.
             Result = True
         Catch ex As Exception
             ' Debug.Print only produces output in builds where DEBUG is defined.

@@ -120,8 +120,8 @@ Partial Friend Class FormImport
                 Case Else
 
                     Info.Text = LanguageAttribute(62).ToString 'Datensatz wird erstellt...
-                    ' If no row qualifies, CopyToDataTable throws, and the Catch below returns 0.
-                    Dim nImport As DataTable = AVAdb.Select("[Type] <> 'Root' and [WBS] <> ''").CopyToDataTable
+                    ' If no row qualifies, no WBS is collected.
+                    Dim nImport As DataRow() = AVAdb.Select("[Type] <> 'Root' and [WBS] <> ''")
                     Dim query0 = From t In nImport
                                  Group By WBS = t.Item("WBS").ToString Into g1 = Group
                                  Where WBS.ToString <> "" AndAlso g1.Count > 1
@@ -129,9 +129,8 @@ Partial Friend Class FormImport
                     For Each nGroup As IEnumerable(Of DataRow) In query0
                         For Each nRow As DataRow In nGroup
                             ' Collects the values that occur more than once, separated by CrLf. A value already
-                            ' found anywhere in the list, even inside a longer one, is not added
-                            ' again.
-                            If InStr(UniqueWBS, nRow.Item("WBS").ToString, CompareMethod.Text) = 0 Then
+                            ' found as a whole line of the list is not added again.
+                            If InStr(vbCrLf + UniqueWBS + vbCrLf, vbCrLf + nRow.Item("WBS").ToString + vbCrLf, CompareMethod.Text) = 0 Then
                                 If UniqueWBS = "" Then
                                     UniqueWBS = nRow.Item("WBS").ToString
                                 Else
@@ -143,14 +142,14 @@ Partial Friend Class FormImport
 
                     ' The root row has an empty KEY, so only the imported rows can reach this
                     ' list.
-                    Dim nKeyImport As DataTable = AVAdb.Select("[KEY] <> ''").CopyToDataTable
+                    Dim nKeyImport As DataRow() = AVAdb.Select("[KEY] <> ''")
                     Dim query1 = From t In nKeyImport
                                  Group By KEY = t.Item("KEY").ToString Into g1 = Group
                                  Where KEY.ToString <> "" AndAlso g1.Count > 1
                                  Select g1
                     For Each nGroup As IEnumerable(Of DataRow) In query1
                         For Each nRow As DataRow In nGroup
-                            If InStr(UniqueKEY, nRow.Item("KEY").ToString, CompareMethod.Text) = 0 Then
+                            If InStr(vbCrLf + UniqueKEY + vbCrLf, vbCrLf + nRow.Item("KEY").ToString + vbCrLf, CompareMethod.Text) = 0 Then
                                 If UniqueKEY = "" Then
                                     UniqueKEY = nRow.Item("KEY").ToString
                                 Else

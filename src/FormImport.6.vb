@@ -143,14 +143,13 @@ Partial Class FormImport
                                     End If
                                 End If
                                 If Eventual <> "" Then myRow("TextShort") = Eventual + " || " & myRow("TextShort")
-                                ' Price and unit are read only when "pzzv" exists. Otherwise the
-                                ' price is 0 and UnitType stays unset.
-                                myRow("UnitPrice") = XML_getValueDouble(GetDecimalChar(True), aNodeKid4, "pos-eigenschaften\preis\gesamt", 0)
-                                myRow("UnitType") = XML_getValueString(aNodeKid4, "pos-eigenschaften\einheit", XML_Attribut.InnerText, "")
                             Else
                                 myRow("Type") = "Item"
                                 myRow("UnitPrice") = 0
                             End If
+                            ' Price and unit are read whether or not "pzzv" exists.
+                            myRow("UnitPrice") = XML_getValueDouble(GetDecimalChar(True), aNodeKid4, "pos-eigenschaften\preis\gesamt", 0)
+                            myRow("UnitType") = XML_getValueString(aNodeKid4, "pos-eigenschaften\einheit", XML_Attribut.InnerText, "")
                             AVAdb.Rows.Add(myRow)
 
                         ElseIf aNodeKid4.Name.ToString.ToLower = "ungeteilteposition".ToLower Then
@@ -191,22 +190,21 @@ Partial Class FormImport
                                     End If
                                 End If
                                 If Eventual <> "" Then myRow("TextShort") = Eventual + " || " & myRow("TextShort")
-                                myRow("UnitPrice") = XML_getValueDouble(GetDecimalChar(True), aNodeKid4, "pos-eigenschaften\preis\gesamt", 0)
-                                myRow("UnitType") = XML_getValueString(aNodeKid4, "pos-eigenschaften\einheit", XML_Attribut.InnerText, "")
                             Else
                                 myRow("Type") = "Item"
                                 myRow("UnitPrice") = 0
                             End If
+                            myRow("UnitPrice") = XML_getValueDouble(GetDecimalChar(True), aNodeKid4, "pos-eigenschaften\preis\gesamt", 0)
+                            myRow("UnitType") = XML_getValueString(aNodeKid4, "pos-eigenschaften\einheit", XML_Attribut.InnerText, "")
                             AVAdb.Rows.Add(myRow)
                         End If
                     Next
                 End If
 
                 ' Each child that has children is walked again with the same root. Its rows follow
-                ' the parent's row, so the table keeps document order. The returned flag is
-                ' ignored: a failure inside a subtree drops only the rest of that subtree, and
-                ' this level goes on.
-                If aNodeKid3.HasChildNodes Then Me.ONORMimp(rNode, aNodeKid3)
+                ' the parent's row, so the table keeps document order. A failure inside a
+                ' subtree makes this level fail too.
+                If aNodeKid3.HasChildNodes AndAlso Not Me.ONORMimp(rNode, aNodeKid3) Then Return False
 
             Next
             Return True

@@ -57,7 +57,7 @@ Partial Friend Class FormImport
         html_file = html_file + "</tr>"
         html_file = html_file + "<tr>"
         html_file = html_file + " <td valign='top'>" & LanguageAttribute(9).Replace(" ", "&nbsp;") & "&nbsp;&nbsp</td>"
-        html_file = html_file + " <td valign='top'>" & AVAattribute(9).ToString.Replace(" ", "&nbsp;") & "</font</td>"
+        html_file = html_file + " <td valign='top'>" & AVAattribute(9).ToString.Replace(" ", "&nbsp;") & "&nbsp;&nbsp</td>"
         html_file = html_file + "</tr>"
         html_file = html_file + "<tr>"
         html_file = html_file + " <td valign='top'>" & LanguageAttribute(10).Replace(" ", "&nbsp;") & "&nbsp;&nbsp</td>"

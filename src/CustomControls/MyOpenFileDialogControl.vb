@@ -294,9 +294,9 @@ Public Class MyOpenFileDialogControl
         If mOk Then
             ' Text comparison makes ".X81" match ".x81". The surrounding pipes keep a part like
             ' ".x8" from matching inside ".x81".
-            If InStr("|||.x81|.x82|.x83|||", "|" + Path.GetExtension(AktFile) + "|", CompareMethod.Text) > 0 Then
+            If InStr("|.x81|.x82|.x83|", "|" + Path.GetExtension(AktFile) + "|", CompareMethod.Text) > 0 Then
                 Call readGAEB()
-            ElseIf InStr("|||.onlv|||", "|" + Path.GetExtension(AktFile) + "|", CompareMethod.Text) > 0 Then
+            ElseIf InStr("|.onlv|", "|" + Path.GetExtension(AktFile) + "|", CompareMethod.Text) > 0 Then
                 Call readONORM()
             End If
         End If

@@ -88,6 +88,11 @@ Public Class ImportJobs
         Assert.Single(messages)
         Assert.StartsWith(Gui.Texts()(20), messages(0))
         Assert.Equal("", result)
+        ' An item without its ID fails below the top level: the import must not report success.
+        messages = Import(Tender(Sub(x) ById(x, "ITEM-01-02-0020").RemoveAttribute("ID")), result)
+        Assert.Single(messages)
+        Assert.StartsWith(Gui.Texts()(20), messages(0))
+        Assert.Equal("", result)
     End Sub
 
     <Fact>
@@ -102,6 +107,13 @@ Public Class ImportJobs
         Assert.Equal(12.5, CDbl(item("UnitPrice")))
         Assert.Matches("<image Encoding=""base64""[^>]*>iVBOR", item("TextLongXML").ToString)
         Assert.Equal(5, rows.Select("[Type] = 'Title'").Length)
+        ' Positions without a marker element keep their unit and price.
+        Dim file = Path.Combine(Gui.NewTempFolder, "tender.onlv")
+        IO.File.WriteAllText(file, Text.RegularExpressions.Regex.Replace(IO.File.ReadAllText(Path.Combine(Gui.Examples, "sample.onlv")), "<pzzv>\s*<normalposition />\s*</pzzv>", ""))
+        Assert.Empty(Import(file, result))
+        rows = ImportRows(result)
+        Assert.Equal("m", rows.Select("[WBS] = '01.01.01B'")(0)("UnitType"))
+        Assert.Equal(3.1, CDbl(rows.Select("[TextShort] = 'Humus abtragen'")(0)("UnitPrice")))
         Assert.Equal("ONORM", New INIRegistry().QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastType", ""))
     End Sub
 
