@@ -156,9 +156,13 @@ Class INIunicode
         If m_Pfad = "" Then Return ret
         If Not System.IO.File.Exists(m_Pfad) Then Return ret
 
-        ' The file is read as UTF-16 without converting it first. CompareMethod.Text matches
+        If m_isUnicode = False Then convertANSI2UNICODE()
+
+        ' The file is UTF-16 after the conversion above. CompareMethod.Text matches
         ' case-insensitively, and every occurrence of "[Old]" is replaced, also inside values.
         System.IO.File.WriteAllText(m_Pfad, Replace(System.IO.File.ReadAllText(m_Pfad, System.Text.Encoding.Unicode), "[" & OldSchlüssel & "]", "[" & NewSchlüssel & "]", 1, -1, CompareMethod.Text), System.Text.Encoding.Unicode)
+        ' A failed read or write reports False.
+        If Err.Number <> 0 Then ret = False
         Return ret
     End Function
 
@@ -332,7 +336,7 @@ Class INIunicode
                     AnzZeichen += str.Length + 1
                     ' A line starting with ten dashes ends the read, and later lines are dropped.
                     If Left(str, Len("----------")) = "----------" Then Exit Do
-                    If str.Substring(1, 1) <> ";" AndAlso Trim(str) <> "" Then
+                    If str.Substring(0, 1) <> ";" AndAlso Trim(str) <> "" Then
                         If str.Contains("=") Then
                             'erstelle eine neue Zeile
                             ReDim Preserve ret(UBound(ret) + 1)

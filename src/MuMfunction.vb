@@ -55,6 +55,7 @@ Public Class MuMfunction
 				End If
 			End If
 		Catch ex As Exception
+			Return TextLongHTML
 		End Try
 
 		Try
@@ -137,7 +138,7 @@ Public Class MuMfunction
 			' none is left.
 			Do While InStr(xRet, "<" & ArrayA(i).ToString & ">", CompareMethod.Text) > 0
 				X = InStr(xRet, "<" & ArrayA(i).ToString & ">", CompareMethod.Text)
-				Y = InStr(X + Len("<" & ArrayA(i).ToString & ">") + 1, xRet, "</" & ArrayA(i).ToString & ">", CompareMethod.Text)
+				Y = InStr(X + Len("<" & ArrayA(i).ToString & ">"), xRet, "</" & ArrayA(i).ToString & ">", CompareMethod.Text)
 				s2 = Mid(xRet, X, (Y - X) + Len("</" & ArrayA(i).ToString & ">")) 'String2Ext
 				xRet = Replace(xRet, s2, "", , , CompareMethod.Text)
 			Loop

@@ -20,6 +20,10 @@ Public Class HtmlJobs
         Assert.Contains("src=""" & (folder & "\imgITEM-01-01-0020_001.png").ToLower & """", html)
         Assert.DoesNotContain("base64", html)
         Assert.Contains("font-family: Verdana", html)
+        ' An empty complement block goes, and the text after it stays.
+        html = New MuMfunction().Convert_TextLongXML2HTML("<p>A</p><ComplTSA></ComplTSA><p>Mitte</p><ComplTSA>x</ComplTSA>", "X", folder)
+        Assert.Contains("Mitte", html)
+        Assert.DoesNotContain("Compl", html)
     End Sub
 
 End Class
