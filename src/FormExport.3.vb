@@ -423,6 +423,7 @@ Partial Friend Class Formexport
         g.FillRectangle(Brushes.Black, 1, 1, 5, 1)
         g.FillRectangle(Brushes.Black, 2, 2, 3, 1)
         g.FillRectangle(Brushes.Black, 3, 3, 1, 1)
+        g.Dispose()
         D_Save.BackgroundImage = flagAct
 
         ' Flag zeichnen - passiv
@@ -431,6 +432,7 @@ Partial Friend Class Formexport
         g1.FillRectangle(Brushes.Silver, 1, 1, 5, 1)
         g1.FillRectangle(Brushes.Silver, 2, 2, 3, 1)
         g1.FillRectangle(Brushes.Silver, 3, 3, 1, 1)
+        g1.Dispose()
 
         B_Save.Top = B_Cancel.Top
         ' B_Save overlaps D_Save by one pixel, so the two look like one split button.

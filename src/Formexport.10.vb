@@ -137,7 +137,7 @@ Partial Friend Class Formexport
 					_ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelTEXT, "ID", 1, "")
 				ElseIf dt.Columns(i).ColumnName.ToLower = "ObjParentGID".ToLower Then
 					_ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelTEXT, "ParentID", 1, "")
-				ElseIf dt.Columns(i).ColumnName.ToLower = "ID".ToLower Then
+				ElseIf dt.Columns(i).ColumnName.ToLower = "ItemGID".ToLower Then
 					_ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelTEXT, "ItemID", 1, "")
 				ElseIf dt.Columns(i).ColumnName.ToLower = "ID".ToLower Then
 					_ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelTEXT, "DBID", 1, "")

@@ -17,6 +17,7 @@ Partial Friend Class Formexport
         On Error Resume Next
         tab_00.Focus()
 
+        If cmS IsNot Nothing Then cmS.Dispose()
         cmS = New ContextMenuStrip
         Dim m0 As ToolStripItem = cmS.Items.Add(LanguageAttribute(71).ToString, Nothing, AddressOf Me.cMenu_Click)
         m0.Name = "x1"
@@ -150,8 +151,8 @@ Partial Friend Class Formexport
         End If
 
         FormEnable()
-        ' Below zero means the export failed. Zero shows message 75 and also results when no
-        ' format matched.
+        ' Below zero means the sheet limit was passed. Zero shows message 75 and also results
+        ' when no format matched or the export ended on an error.
         If value < 0 Then
             MsgBox(LanguageAttribute(83).ToString, 65600, "ValvoZa Interface: " & LanguageAttribute(65))
             Return
@@ -214,17 +215,19 @@ Partial Friend Class Formexport
 
         ' device-contexts wieder freigeben
         myFormGraphics.ReleaseHdc(myFormDC)
+        myFormGraphics.Dispose()
         ' Both device contexts must be released before GDI+ draws on the image again.
         myGraphics.ReleaseHdc(myDestDC)
+        myGraphics.Dispose()
 
         ' transparenz verleihen
         Dim myNewImage2 As Image = myNewImage
         myGraphics = Graphics.FromImage(myNewImage2)
 
-        myGraphics.FillRectangle(
-            New SolidBrush(Color.FromArgb(CInt(255 * nOpacity), 255, 255, 255)),
-            nForm.ClientRectangle)
+        Dim myBrush As New SolidBrush(Color.FromArgb(CInt(255 * nOpacity), 255, 255, 255))
+        myGraphics.FillRectangle(myBrush, nForm.ClientRectangle)
 
+        myBrush.Dispose()
         myGraphics.Dispose()
 
         ' ergebnis liefern

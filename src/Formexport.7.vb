@@ -13,9 +13,8 @@ Partial Friend Class Formexport
     ''' </summary>
     Private Function Exp_DA11(ByVal nFile As String, ByVal nExtend As Boolean) As Integer
         Dim AnzPos As Integer = 0
-        ' Any statement that throws is skipped and the run continues with the next one, so the
-        ' writer is still closed and a count is still returned after an error.
-        On Error Resume Next
+        ' A statement that throws ends the export at eFehler below.
+        On Error GoTo eFehler
         Dim drs As DataRow, drsa As DataRow(), AVA As String, ZeilenText As String = "", AnzString As String, AVATitel As String, Gruppe As String, Kapitelnr As String
         Dim Kapiteltext As String, IDKurz As String
         Dim lastPosItem As String = ""
@@ -354,6 +353,12 @@ Partial Friend Class Formexport
         ' lines are not counted in the result.
         If AnzPos <= 0 AndAlso IO.File.Exists(nFile) Then IO.File.Delete(nFile)
         Return AnzPos
+eFehler:
+        ' The writer is closed and the unfinished file removed. 0 reports that nothing was
+        ' exported.
+        If sw IsNot Nothing Then sw.Close()
+        If IO.File.Exists(nFile) Then IO.File.Delete(nFile)
+        Return 0
     End Function
 
 End Class

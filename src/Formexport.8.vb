@@ -14,9 +14,8 @@ Partial Friend Class Formexport
         Dim index As Integer
         ' This counts written quantity lines only. Head, text and end records are not counted.
         Exp_DA12 = 0
-        ' From here a runtime error does not abort the export. The failing statement is skipped
-        ' and writing carries on.
-        On Error Resume Next
+        ' From here a runtime error ends the export at eFehler below.
+        On Error GoTo eFehler
 
         index = 0
         Dim strg As String = ""
@@ -58,9 +57,9 @@ Partial Friend Class Formexport
         s1 = Strings.Left(ProjectCode, 63)
         ' The project code is cut to 63 characters so the padding count never goes negative.
         writer.Write("00" & New String(" ", 9) & "23.004" & New String(" ", 6) & s1 & New String(" ", 63 - s1.Length) & vbCrLf)
-        ' The title is not cut to 14 characters, so it must fit in 14 for the padding count to
-        ' stay non-negative.
-        writer.Write("1201" & New String(" ", 14) & New String(" ", 14) & "  N" & s4 & New String(" ", 14 - s4.Length) & vbCrLf, True)
+        ' The title is not cut to 14 characters. A longer one makes the padding count negative,
+        ' which ends the export at eFehler.
+        writer.Write("1201" & New String(" ", 14) & New String(" ", 14) & "  N" & s4 & New String(" ", 14 - s4.Length) & vbCrLf)
 
         Dim r As DataRow = Nothing
         Dim rows() As DataRow = Nothing
@@ -294,7 +293,13 @@ Partial Friend Class Formexport
         ' A count of 0 or less removes the file, so no file with only head and end records is left
         ' behind. Close above has to run first.
         If Exp_DA12 <= 0 AndAlso System.IO.File.Exists(nFile) Then System.IO.File.Delete(nFile)
-
+        Exit Function
+eFehler:
+        ' The writer is closed and the unfinished file removed. 0 reports that nothing was
+        ' exported.
+        If writer IsNot Nothing Then writer.Close()
+        If System.IO.File.Exists(nFile) Then System.IO.File.Delete(nFile)
+        Exp_DA12 = 0
     End Function
 
 #End Region

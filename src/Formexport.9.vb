@@ -52,9 +52,8 @@ Partial Class Formexport
         Dim SoTxZeileXTitle As String
 
         Exp_X31 = 0
-        ' Any failing statement from here on is skipped and the export carries on, so a bad row or
-        ' a missing control leaves that node incomplete instead of stopping the export.
-        On Error Resume Next
+        ' A failing statement from here on ends the export at eFehler below.
+        On Error GoTo eFehler
         Zaehler = 0
         SoTxZeileXTitle = ""
         SoTxZeileXTitle = ""
@@ -373,6 +372,11 @@ Partial Class Formexport
                 xmlDoc.Save(nFile)
             End If
         End If
+        Exit Function
+eFehler:
+        ' An unfinished file is removed. 0 reports that nothing was exported.
+        If System.IO.File.Exists(nFile) Then System.IO.File.Delete(nFile)
+        Exp_X31 = 0
     End Function
 
     ''' <summary>

@@ -18,7 +18,7 @@ Public Class TextBoxOwn
     Private Declare Function ReleaseDC Lib "user32" _
      (ByVal hwnd As IntPtr, ByVal hdc As IntPtr) As Int32
 
-    Private Declare Function GetDC Lib "user32" _
+    Private Declare Function GetWindowDC Lib "user32" _
      (ByVal hwnd As IntPtr) As IntPtr
 
     ' neue Eigenschaft Bordercolor
@@ -77,8 +77,8 @@ Public Class TextBoxOwn
     Protected Overridable Sub DrawBorder()
         On Error Resume Next
 
-        ' Canvas für neuen Rand holen
-        Dim hdc As IntPtr = GetDC(Me.Handle)
+        ' Canvas des ganzen Fensters holen, samt Rand des Systems
+        Dim hdc As IntPtr = GetWindowDC(Me.Handle)
 
         ' Graphik Objekt erzeugen
         Dim gra As Graphics = Graphics.FromHdc(hdc)

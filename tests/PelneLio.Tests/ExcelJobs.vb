@@ -66,7 +66,7 @@ Public Class ExcelJobs
         Assert.Empty(SaveOnExcelTab(table, folder))
         Assert.Equal(folder & "\Report.xml", Opened(record))
         Dim cells = Rows(Path.Combine(folder, "Report.xml"))
-        Assert.Equal({"String:ID", "String:ParentID", "String:ItemID", "String:Qnt", "String:Label", "String:Structure"}, cells(0))
+        Assert.Equal({"String:ID", "String:ParentID", "String:DBID", "String:Qnt", "String:Label", "String:Structure"}, cells(0))
         Assert.Equal({"String:" & gid.ToString, "String:" & Guid.Empty.ToString, "Number:7", "Number:2.5", "String:A", "Number:3"}, cells(1))
         Assert.Equal(3, cells.Count)
 

@@ -142,6 +142,21 @@ Public Class ExportJobs
     End Sub
 
     <Fact>
+    Public Sub ExportsThatCannotWriteTheirFileReportNothingExported()
+        Dim form = OpenExport()
+        Try
+            Dim file As String = Path.Combine(Gui.NewTempFolder, "missing", "export")
+            For Each kind In {"DA11", "DA12", "X31"}
+                CType(form.Controls("tab_" & kind), Button).PerformClick()
+                Dim args As Object() = If(kind = "DA11", {file, False}, {file})
+                Assert.Equal(0, CInt(GetType(Formexport).GetMethod("Exp_" & kind, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, args)))
+            Next
+        Finally
+            form.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SettingsAndTheLastTabComeBack()
         Dim sheet As Integer = 2 + Environment.TickCount Mod 500
         Dim form = OpenExport()
