@@ -145,7 +145,6 @@ Partial Class FormImport
                                 If Eventual <> "" Then myRow("TextShort") = Eventual + " || " & myRow("TextShort")
                             Else
                                 myRow("Type") = "Item"
-                                myRow("UnitPrice") = 0
                             End If
                             ' Price and unit are read whether or not "pzzv" exists.
                             myRow("UnitPrice") = XML_getValueDouble(GetDecimalChar(True), aNodeKid4, "pos-eigenschaften\preis\gesamt", 0)
@@ -192,7 +191,6 @@ Partial Class FormImport
                                 If Eventual <> "" Then myRow("TextShort") = Eventual + " || " & myRow("TextShort")
                             Else
                                 myRow("Type") = "Item"
-                                myRow("UnitPrice") = 0
                             End If
                             myRow("UnitPrice") = XML_getValueDouble(GetDecimalChar(True), aNodeKid4, "pos-eigenschaften\preis\gesamt", 0)
                             myRow("UnitType") = XML_getValueString(aNodeKid4, "pos-eigenschaften\einheit", XML_Attribut.InnerText, "")
