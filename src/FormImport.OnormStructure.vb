@@ -371,11 +371,11 @@ Partial Friend Class FormImport
   'Grafik extrahieren und Base64-codiertes Bild-Element erstellen
   ' ------------------------------------------------------
 
-  Private Function ONORM_GetImage(ByVal nRootItem As XmlNode, ByVal nAktIem As XmlNode) As String
+  Private Function ONORM_GetImage(ByVal nRootItem As XmlNode, ByVal nAktItem As XmlNode) As String
     On Error Resume Next
     Dim ret As String = ""
-    If Not (IsNothing(nRootItem) OrElse IsNothing(nAktIem) OrElse IsNothing(XML_getNode(nAktIem.ParentNode, "grafiklinks"))) Then
-      For Each nNode As XmlNode In XML_getNode(nAktIem.ParentNode, "grafiklinks").ChildNodes
+    If Not (IsNothing(nRootItem) OrElse IsNothing(nAktItem) OrElse IsNothing(XML_getNode(nAktItem.ParentNode, "grafiklinks"))) Then
+      For Each nNode As XmlNode In XML_getNode(nAktItem.ParentNode, "grafiklinks").ChildNodes
         If nNode.Name.ToString.ToLower = ("grafiklink").ToLower Then
           Dim objNummer As String = nNode.Attributes("linkid").InnerText
           If Not objNummer.Trim = "" Then

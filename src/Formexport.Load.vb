@@ -493,7 +493,7 @@ Partial Friend Class Formexport
         Aktiv.BringToFront()
 
         ' Letzen aktiven Programmpunkt noch einmal aufrufen
-        myTab = "tab_" & SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastTab", "")
+        myTab = "tab_" & SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastTab", "")
 
         Dim mybutton As Button = TryCast(Me.Controls(myTab), Button)
         ' A hidden format button must not be reopened, so tabClick gets Nothing instead.

@@ -124,12 +124,12 @@ Partial Friend Class Formexport
         ' key.
         If ReadInfos = True OrElse RegType = "" Then Exit Sub
         ' The registry value name is taken from the control's Tag.
-        SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, T100.Tag.ToString, T100.Value)
+        SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, T100.Tag.ToString, T100.Value)
     End Sub
     Private Sub T101_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles T101.ValueChanged
         On Error Resume Next
         If ReadInfos = True OrElse RegType = "" Then Exit Sub
-        SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, T101.Tag.ToString, T101.Value)
+        SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, T101.Tag.ToString, T101.Value)
     End Sub
 
     Private Sub T102_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
@@ -137,7 +137,7 @@ Partial Friend Class Formexport
         On Error Resume Next
         If ReadInfos Then Exit Sub
         Dim jo As TextBox = TryCast(sender, TextBox)
-        SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, jo.Text)
+        SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, jo.Text)
     End Sub
 
     Private Sub CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles L113.CheckedChanged, L112.CheckedChanged, L111.CheckedChanged, L110.CheckedChanged, L109.CheckedChanged, L108.CheckedChanged, L107.CheckedChanged, L106.CheckedChanged, L105.CheckedChanged, L104.CheckedChanged, L103.CheckedChanged, L102.CheckedChanged, L115.CheckedChanged, L114.CheckedChanged, L116.CheckedChanged, L117.CheckedChanged, L118.CheckedChanged
@@ -145,7 +145,7 @@ Partial Friend Class Formexport
         If ReadInfos Then Exit Sub
         Dim jo As CheckBox = TryCast(sender, CheckBox)
         If jo.Name = L116.Name Then
-            SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
+            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
             ' L116 and L117 are kept opposite, but only L116 is stored. Changing L117 flips L116,
             ' which raises this handler again and writes L116's value.
             L117.Checked = Not L116.Checked
@@ -155,10 +155,10 @@ Partial Friend Class Formexport
             ' ReadInfos is raised so that unchecking the partner box does not re-enter this
             ' handler. That is why the partner's "0" is written here explicitly.
             ReadInfos = True
-            SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
+            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
             If L111.Checked Then
                 L114.Checked = False
-                SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, L114.Tag.ToString, "0")
+                SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, L114.Tag.ToString, "0")
             End If
             GAEBCheckValues()
             ' Under On Error Resume Next this line still runs after a failure above, so the flag
@@ -166,15 +166,15 @@ Partial Friend Class Formexport
             ReadInfos = False
         ElseIf jo.Name = L114.Name Then
             ReadInfos = True
-            SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
+            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
             If L114.Checked Then
                 L111.Checked = False
-                SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, L111.Tag.ToString, "0")
+                SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, L111.Tag.ToString, "0")
             End If
             GAEBCheckValues()
             ReadInfos = False
         Else
-            SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
+            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
             GAEBCheckValues()
         End If
 

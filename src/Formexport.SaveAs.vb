@@ -76,13 +76,13 @@ Partial Friend Class Formexport
             If System.IO.Directory.Exists(AVAattribute(92)) Then
                 saveFileDialog1.InitialDirectory = AVAattribute(92)
             Else
-                If System.IO.Directory.Exists(SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, "")) Then
-                    saveFileDialog1.InitialDirectory = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, "")
+                If System.IO.Directory.Exists(SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, "")) Then
+                    saveFileDialog1.InitialDirectory = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, "")
                 End If
             End If
         Else
-            If System.IO.Directory.Exists(SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, "")) Then
-                saveFileDialog1.InitialDirectory = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, "")
+            If System.IO.Directory.Exists(SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, "")) Then
+                saveFileDialog1.InitialDirectory = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, "")
             End If
         End If
         saveFileDialog1.FileName = ""
@@ -133,7 +133,7 @@ Partial Friend Class Formexport
         End If
         ' The folder is remembered per format, e.g. C:\Proj\bill.d11 stores C:\Proj. It is saved
         ' before the export runs, so it is kept even if the export fails.
-        SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, Path.GetDirectoryName(myFiles))
+        SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", Aktiv.Tag.ToString, Path.GetDirectoryName(myFiles))
 
 
         Dim value As Integer

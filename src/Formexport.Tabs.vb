@@ -167,30 +167,30 @@ Partial Friend Class Formexport
             S_Value = ""
 
             Me.T100.Value = 1
-            S_Value = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T100.Tag.ToString, "")
+            S_Value = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T100.Tag.ToString, "")
             ' The default is set before the read, so a missing, non-numeric or out-of-range value
             ' keeps 1; accepted range is 1 to 9999.
             If IsNumeric(S_Value) AndAlso CInt(S_Value) >= 1 AndAlso CInt(S_Value) <= 9999 Then Me.T100.Value = CInt(S_Value)
 
             Me.T101.Value = 10
-            S_Value = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T101.Tag.ToString, "")
+            S_Value = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T101.Tag.ToString, "")
             ' Same pattern with default 10 and range 0 to 100.
             If IsNumeric(S_Value) AndAlso CInt(S_Value) >= 0 AndAlso CInt(S_Value) <= 100 Then Me.T101.Value = CInt(S_Value)
 
-            Me.T102.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T102.Tag.ToString, "")
-            Me.T103.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T103.Tag.ToString, "")
-            Me.T104.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T104.Tag.ToString, "")
-            Me.T105.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T105.Tag.ToString, "")
-            Me.T106.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T106.Tag.ToString, "")
-            Me.T107.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T107.Tag.ToString, "")
-            Me.T108.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T108.Tag.ToString, "")
-            Me.T109.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T109.Tag.ToString, "")
-            Me.T110.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T110.Tag.ToString, "")
-            Me.T113.Text = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T113.Tag.ToString, "")
+            Me.T102.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T102.Tag.ToString, "")
+            Me.T103.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T103.Tag.ToString, "")
+            Me.T104.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T104.Tag.ToString, "")
+            Me.T105.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T105.Tag.ToString, "")
+            Me.T106.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T106.Tag.ToString, "")
+            Me.T107.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T107.Tag.ToString, "")
+            Me.T108.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T108.Tag.ToString, "")
+            Me.T109.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T109.Tag.ToString, "")
+            Me.T110.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T110.Tag.ToString, "")
+            Me.T113.Text = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.T113.Tag.ToString, "")
 
             ' Only the first character of the stored text is kept, e.g. "Xyz" gives "X"; when it
             ' is empty or blank, L118 is hidden.
-            Me.FillTitle = Strings.Left(SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L118.Tag.ToString & "_Text", ""), 1).Trim
+            Me.FillTitle = Strings.Left(SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L118.Tag.ToString & "_Text", ""), 1).Trim
             Me.L118.Text = LanguageAttribute(61).ToString.Replace("%1%", FillTitle)
             If Me.FillTitle.Trim <> "" Then
                 Me.L118.Visible = True
@@ -200,81 +200,81 @@ Partial Friend Class Formexport
 
             ' A box is checked only when the stored value is exactly "1"; a missing or any other
             ' value leaves it unchecked.
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L102.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L102.Tag.ToString, "") = "1" Then
                 Me.L102.Checked = True
             Else
                 Me.L102.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L103.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L103.Tag.ToString, "") = "1" Then
                 Me.L103.Checked = True
             Else
                 Me.L103.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L104.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L104.Tag.ToString, "") = "1" Then
                 Me.L104.Checked = True
             Else
                 Me.L104.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L105.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L105.Tag.ToString, "") = "1" Then
                 Me.L105.Checked = True
             Else
                 Me.L105.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L106.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L106.Tag.ToString, "") = "1" Then
                 Me.L106.Checked = True
             Else
                 Me.L106.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L107.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L107.Tag.ToString, "") = "1" Then
                 Me.L107.Checked = True
             Else
                 Me.L107.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L108.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L108.Tag.ToString, "") = "1" Then
                 Me.L108.Checked = True
             Else
                 Me.L108.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L109.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L109.Tag.ToString, "") = "1" Then
                 Me.L109.Checked = True
             Else
                 Me.L109.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L110.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L110.Tag.ToString, "") = "1" Then
                 Me.L110.Checked = True
             Else
                 Me.L110.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L111.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L111.Tag.ToString, "") = "1" Then
                 Me.L111.Checked = True
             Else
                 Me.L111.Checked = False
             End If
             ' L112 to L114 also require ErrorLabelQuantityList to be empty; any entry forces them
             ' off.
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L112.Tag.ToString, "") = "1" AndAlso Me.ErrorLabelQuantityList.Count = 0 Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L112.Tag.ToString, "") = "1" AndAlso Me.ErrorLabelQuantityList.Count = 0 Then
                 Me.L112.Checked = True
             Else
                 Me.L112.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L113.Tag.ToString, "") = "1" AndAlso Me.ErrorLabelQuantityList.Count = 0 Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L113.Tag.ToString, "") = "1" AndAlso Me.ErrorLabelQuantityList.Count = 0 Then
                 Me.L113.Checked = True
             Else
                 Me.L113.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L114.Tag.ToString, "") = "1" AndAlso Me.ErrorLabelQuantityList.Count = 0 Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L114.Tag.ToString, "") = "1" AndAlso Me.ErrorLabelQuantityList.Count = 0 Then
                 Me.L114.Checked = True
             Else
                 Me.L114.Checked = False
             End If
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L115.Tag.ToString, "") = "1" Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L115.Tag.ToString, "") = "1" Then
                 Me.L115.Checked = True
             Else
                 Me.L115.Checked = False
             End If
             ' Reads L118.Visible as set above, so a hidden L118 is always unchecked whatever is
             ' stored.
-            If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L118.Tag.ToString, "") = "1" AndAlso Me.L118.Visible = True Then
+            If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L118.Tag.ToString, "") = "1" AndAlso Me.L118.Visible = True Then
                 Me.L118.Checked = True
             Else
                 Me.L118.Checked = False
@@ -290,7 +290,7 @@ Partial Friend Class Formexport
             Else
                 ' L116 and L117 are kept opposite; only a stored "0" selects L117, anything else
                 ' selects L116.
-                If SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L116.Tag.ToString, "") = "0" Then
+                If SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & Me.RegType, Me.L116.Tag.ToString, "") = "0" Then
                     Me.L116.Checked = False
                     Me.L117.Checked = True
                 Else
@@ -353,7 +353,7 @@ Partial Friend Class Formexport
 
         ' Saved for every tab, ONLV and Excel included, as the button name without "tab_" that
         ' the load looks up, under the common key rather than the per-language subkey.
-        Call SetttingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastTab", Me.Aktiv.Tag)
+        Call SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", "LastTab", Me.Aktiv.Tag)
         ReadInfos = False
     End Sub
     ''' <summary>

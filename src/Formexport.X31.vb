@@ -128,30 +128,30 @@ Partial Class Formexport
         XML_setNode(xmlDoc, Doc_Node_QtyDeter, "DP", "31")
 
         'PROJECT CUSTOMER Header OWN
-        Dim SetttingsName() As String
-        Dim SetttingsDATA() As String
-        Dim SetttingsDATA_Work() As String
+        Dim SettingsName() As String
+        Dim SettingsDATA() As String
+        Dim SettingsDATA_Work() As String
         Dim varA As Int32
         Dim varB As Int32
 
         'PROJECT CUSTOMER Adress
-        SetttingsName = Nothing
-        SetttingsDATA = Nothing
-        SetttingsName = Split("Name1|Name2|Street|PCode|City|Phone|Fax|Email", "|", -1, CompareMethod.Text)
+        SettingsName = Nothing
+        SettingsDATA = Nothing
+        SettingsName = Split("Name1|Name2|Street|PCode|City|Phone|Fax|Email", "|", -1, CompareMethod.Text)
         ' Filled with the names only to give it the same length. Every entry is overwritten from
         ' the registry below.
-        SetttingsDATA = Split("Name1|Name2|Street|PCode|City|Phone|Fax|Email", "|", -1, CompareMethod.Text)
-        For varA = 0 To UBound(SetttingsName, 1)
-            SetttingsDATA(varA) = SetttingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", SetttingsName(varA), "").Trim
+        SettingsDATA = Split("Name1|Name2|Street|PCode|City|Phone|Fax|Email", "|", -1, CompareMethod.Text)
+        For varA = 0 To UBound(SettingsName, 1)
+            SettingsDATA(varA) = SettingsREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO", SettingsName(varA), "").Trim
         Next
         ' The OWN block is written only when Name1 is set. Empty fields inside it are left out.
-        If SetttingsDATA(0) <> "" Then
+        If SettingsDATA(0) <> "" Then
             Dim Doc_Node_Customer As XmlNode
             Dim Doc_Node_Customer_SubNode As XmlNode
             Doc_Node_Customer = XML_setNode(xmlDoc, Doc_Node_QtyDeter, "OWN", "")
             Doc_Node_Customer_SubNode = XML_setNode(xmlDoc, Doc_Node_Customer, "Address", "")
-            For varA = 0 To UBound(SetttingsName, 1)
-                If SetttingsDATA(varA) <> "" Then XML_setNode(xmlDoc, Doc_Node_Customer_SubNode, SetttingsName(varA), SetttingsDATA(varA))
+            For varA = 0 To UBound(SettingsName, 1)
+                If SettingsDATA(varA) <> "" Then XML_setNode(xmlDoc, Doc_Node_Customer_SubNode, SettingsName(varA), SettingsDATA(varA))
             Next
         End If
 
@@ -364,8 +364,8 @@ Partial Class Formexport
                 Me.Info.Refresh()
                 ' MuM_Code served only the parent lookups while building, so it is removed just
                 ' before saving, after the last lookup.
-                For Each chaildNode As XmlNode In Doc_Node_BoQ
-                    ProcesNode(chaildNode)
+                For Each childNode As XmlNode In Doc_Node_BoQ
+                    ProcessNode(childNode)
                 Next
 
 
@@ -383,7 +383,7 @@ eFehler:
     ''' Recursively removes the MuM_Code attribute from a node and all its descendants. Text nodes
     ''' have no attribute collection and are only walked.
     ''' </summary>
-    Private Sub ProcesNode(ByVal nNode As XmlNode)
+    Private Sub ProcessNode(ByVal nNode As XmlNode)
         Dim AttList As Integer
         Dim Node_Next As XmlNode
         Dim ListNr As Integer
@@ -400,7 +400,7 @@ eFehler:
             Next
         End If
         For Each Node_Next In nNode.ChildNodes
-            ProcesNode(Node_Next)
+            ProcessNode(Node_Next)
         Next
     End Sub
 

@@ -41,7 +41,7 @@ Partial Friend Class Formexport
     Friend WithEvents B_Disser As System.Windows.Forms.Button
 
 
-    Private SetttingsREG As New INIRegistry ' Für das Einlesen der Infos von der Registry
+    Private SettingsREG As New INIRegistry ' Für das Einlesen der Infos von der Registry
     ''' <summary>
     ''' The separator defaults to a point until settings say otherwise.
     ''' </summary>
