@@ -4,7 +4,7 @@ Partial Class FormImport
     Function ONORMimp(rNode As System.Xml.XmlNode, nNode As System.Xml.XmlNode) As Boolean
 
         Try
-            Dim ImportNr As String = ""
+            Dim GroupName As String = ""
             Dim Eventual As String = ""
             Eventual = ONORM_LVheader()
 
@@ -14,20 +14,20 @@ Partial Class FormImport
                 ' printed value shows how far the walk got before a failure.
                 ImportFehlerNr = ImportFehlerNr + 1
                 Dim myRow As DataRow
-                ImportNr = ""
+                GroupName = ""
                 ' Element names are matched case-insensitively. Any other element adds no row here
                 ' but is still descended into below.
                 If aNodeKid3.Name.ToString.ToLower = "hg".ToLower Then
-                    ImportNr = "hg"
+                    GroupName = "hg"
                 ElseIf aNodeKid3.Name.ToString.ToLower = "og".ToLower Then
-                    ImportNr = "og"
+                    GroupName = "og"
                 ElseIf aNodeKid3.Name.ToString.ToLower = "lg".ToLower Then
-                    ImportNr = "lg"
+                    GroupName = "lg"
                 ElseIf aNodeKid3.Name.ToString.ToLower = "ulg".ToLower Then
-                    ImportNr = "ulg"
+                    GroupName = "ulg"
                 End If
 
-                If ImportNr <> "" Then
+                If GroupName <> "" Then
                     KnotenAkt = KnotenAkt + 1
                     ' Progress uses floating division and then rounds with CInt, so 1 of 3 nodes
                     ' shows 33%. KnotenAnz must be set above zero before the import. With zero the
@@ -39,9 +39,9 @@ Partial Class FormImport
                     ' Group elements must carry an "nr" attribute. Without it the lookup yields
                     ' Nothing, this throws, and the whole level is abandoned.
                     myRow("WBS") = ONORM_ParentNode(aNodeKid3, aNodeKid3.Attributes("nr").InnerText)
-                    myRow("TextShort") = XML_getValueString(aNodeKid3, ImportNr + "-eigenschaften\ueberschrift", XML_Attribut.InnerText, "")
+                    myRow("TextShort") = XML_getValueString(aNodeKid3, GroupName + "-eigenschaften\ueberschrift", XML_Attribut.InnerText, "")
                     myRow("TextLongTXT") = ""
-                    If ImportNr = "lg" Then
+                    If GroupName = "lg" Then
                         ' Only "lg" groups get attribute text. It is built with whatever Eventual
                         ' holds at that moment.
                         myRow("TextLongXML") = ONORM_LVAttrib(aNodeKid3, Eventual)

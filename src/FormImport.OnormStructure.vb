@@ -331,21 +331,21 @@ Partial Friend Class FormImport
     'liefert die kompletter Eltern OZ bis zum Root ( Gliederungstief )
 
     Dim parentOZ As String                        ' node - oz
-    Dim parentIdx As XmlNode                      ' parent - node
+    Dim parentNode As XmlNode                      ' parent - node
 
     Try
       parentOZ = ""
-      parentIdx = nItemNode
-      Do While Not parentIdx.ParentNode.Name.ToLower = AVAattribute(24).ToLower
-        parentIdx = parentIdx.ParentNode
-        If parentIdx.Name.ToString.ToLower = ("hg").ToLower OrElse
-           parentIdx.Name.ToString.ToLower = ("og").ToLower OrElse
-           parentIdx.Name.ToString.ToLower = ("lg").ToLower OrElse
-           parentIdx.Name.ToString.ToLower = ("ulg").ToLower Then
+      parentNode = nItemNode
+      Do While Not parentNode.ParentNode.Name.ToLower = AVAattribute(24).ToLower
+        parentNode = parentNode.ParentNode
+        If parentNode.Name.ToString.ToLower = ("hg").ToLower OrElse
+           parentNode.Name.ToString.ToLower = ("og").ToLower OrElse
+           parentNode.Name.ToString.ToLower = ("lg").ToLower OrElse
+           parentNode.Name.ToString.ToLower = ("ulg").ToLower Then
           If parentOZ = "" Then
-            parentOZ = parentIdx.Attributes("nr").InnerText
+            parentOZ = parentNode.Attributes("nr").InnerText
           Else
-            parentOZ = parentIdx.Attributes("nr").InnerText + AVAtrennerNormal + parentOZ
+            parentOZ = parentNode.Attributes("nr").InnerText + AVAtrennerNormal + parentOZ
           End If
         End If
       Loop

@@ -31,7 +31,7 @@ Partial Class Formexport
         Me.L103 = New System.Windows.Forms.CheckBox()
         Me.L102 = New System.Windows.Forms.CheckBox()
         Me.L100 = New System.Windows.Forms.Label()
-        Me.Disser = New System.Windows.Forms.Panel()
+        Me.ErrorFrame = New System.Windows.Forms.Panel()
         Me.tab_DA11 = New System.Windows.Forms.Button()
         Me.tab_DA11s = New System.Windows.Forms.Button()
         Me.tab_DA12 = New System.Windows.Forms.Button()
@@ -64,7 +64,7 @@ Partial Class Formexport
         Me.Label3 = New System.Windows.Forms.Label()
         Me.PanelInfo = New System.Windows.Forms.Panel()
         Me.Label4 = New System.Windows.Forms.Label()
-        Me.B_Disser = New System.Windows.Forms.Button()
+        Me.B_ErrorList = New System.Windows.Forms.Button()
         Me.T113 = New syrora.PelneLio.TextBoxOwn()
         Me.T110 = New syrora.PelneLio.TextBoxOwn()
         Me.T109 = New syrora.PelneLio.TextBoxOwn()
@@ -123,7 +123,7 @@ Partial Class Formexport
         Me.pan_GAEB.Controls.Add(Me.L103)
         Me.pan_GAEB.Controls.Add(Me.L102)
         Me.pan_GAEB.Controls.Add(Me.L100)
-        Me.pan_GAEB.Controls.Add(Me.Disser)
+        Me.pan_GAEB.Controls.Add(Me.ErrorFrame)
         Me.pan_GAEB.Location = New System.Drawing.Point(45, 53)
         Me.pan_GAEB.Margin = New System.Windows.Forms.Padding(2, 3, 2, 3)
         Me.pan_GAEB.Name = "pan_GAEB"
@@ -428,15 +428,15 @@ Partial Class Formexport
         Me.L100.TabIndex = 101
         Me.L100.Text = "Blattnr"
         '
-        'Disser
+        'ErrorFrame
         '
-        Me.Disser.BackColor = System.Drawing.Color.MistyRose
-        Me.Disser.Location = New System.Drawing.Point(270, 225)
-        Me.Disser.Margin = New System.Windows.Forms.Padding(2, 3, 2, 3)
-        Me.Disser.Name = "Disser"
-        Me.Disser.Size = New System.Drawing.Size(48, 33)
-        Me.Disser.TabIndex = 132
-        Me.Disser.Visible = False
+        Me.ErrorFrame.BackColor = System.Drawing.Color.MistyRose
+        Me.ErrorFrame.Location = New System.Drawing.Point(270, 225)
+        Me.ErrorFrame.Margin = New System.Windows.Forms.Padding(2, 3, 2, 3)
+        Me.ErrorFrame.Name = "ErrorFrame"
+        Me.ErrorFrame.Size = New System.Drawing.Size(48, 33)
+        Me.ErrorFrame.TabIndex = 132
+        Me.ErrorFrame.Visible = False
         '
         'tab_DA11
         '
@@ -856,22 +856,22 @@ Partial Class Formexport
         Me.Label4.Text = "Label4"
         Me.Label4.Visible = False
         '
-        'B_Disser
+        'B_ErrorList
         '
-        Me.B_Disser.AutoSize = True
-        Me.B_Disser.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
-        Me.B_Disser.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.B_Disser.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.B_Disser.ForeColor = System.Drawing.Color.Red
-        Me.B_Disser.Location = New System.Drawing.Point(278, 545)
-        Me.B_Disser.Margin = New System.Windows.Forms.Padding(2, 3, 2, 3)
-        Me.B_Disser.Name = "B_Disser"
-        Me.B_Disser.Size = New System.Drawing.Size(50, 25)
-        Me.B_Disser.TabIndex = 79
-        Me.B_Disser.TabStop = False
-        Me.B_Disser.Text = "Formel"
-        Me.B_Disser.UseVisualStyleBackColor = True
-        Me.B_Disser.Visible = False
+        Me.B_ErrorList.AutoSize = True
+        Me.B_ErrorList.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.B_ErrorList.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.B_ErrorList.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.B_ErrorList.ForeColor = System.Drawing.Color.Red
+        Me.B_ErrorList.Location = New System.Drawing.Point(278, 545)
+        Me.B_ErrorList.Margin = New System.Windows.Forms.Padding(2, 3, 2, 3)
+        Me.B_ErrorList.Name = "B_ErrorList"
+        Me.B_ErrorList.Size = New System.Drawing.Size(50, 25)
+        Me.B_ErrorList.TabIndex = 79
+        Me.B_ErrorList.TabStop = False
+        Me.B_ErrorList.Text = "Formel"
+        Me.B_ErrorList.UseVisualStyleBackColor = True
+        Me.B_ErrorList.Visible = False
         '
         'T113
         '
@@ -1020,7 +1020,7 @@ Partial Class Formexport
         Me.BackColor = System.Drawing.Color.White
         Me.BackgroundImageLayout = System.Windows.Forms.ImageLayout.None
         Me.ClientSize = New System.Drawing.Size(1266, 610)
-        Me.Controls.Add(Me.B_Disser)
+        Me.Controls.Add(Me.B_ErrorList)
         Me.Controls.Add(Me.PanelInfo)
         Me.Controls.Add(Me.pan_ONORM)
         Me.Controls.Add(Me.tab_ONLV)

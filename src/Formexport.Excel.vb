@@ -115,12 +115,12 @@ Partial Friend Class Formexport
 		Dim u As Integer
 		Dim k As Integer
 		Dim l As Integer
-		Dim nColumnCount As Integer
+		Dim nRowCount As Integer
 		Dim _dt As DataTable
 		On Error Resume Next
 
 		_Return = ""
-		nColumnCount = 0
+		nRowCount = 0
 
 		Info.Tag = LanguageAttribute(81).ToString
 		Info.Text = Info.Tag.ToString & " ..."
@@ -155,13 +155,13 @@ Partial Friend Class Formexport
 			Next i
 			_ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.ExcelXEND, "", 0, "")
 
-			nColumnCount = 0
+			nRowCount = 0
 			For i = 0 To dt.Rows.Count - 1
 				' Progress is computed before the increment, so the first row shows 0% and the
 				' last stays below 100%.
-				Info.Text = Info.Tag.ToString & " (" & CInt(nColumnCount / dt.Rows.Count * 100) & "%)"
+				Info.Text = Info.Tag.ToString & " (" & CInt(nRowCount / dt.Rows.Count * 100) & "%)"
 				Info.Refresh()
-				nColumnCount += 1
+				nRowCount += 1
 				_ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelXNEW, "", 0, "")
 				For u = 0 To dt.Columns.Count - 1
 					' GUID-list columns are checked first, so they are written as text even if
@@ -203,7 +203,7 @@ Partial Friend Class Formexport
 		Dim iAnz As Integer
 		Dim i As Integer
 		Dim _Count As Integer
-		Dim WartungsXMLName As String
+		Dim cspFolder As String
 		tab_00.Focus()
 		If Vorlagen.SelectedIndex = -1 Then Exit Sub
 		If Vorlagen.Text = "" Then Exit Sub
@@ -240,28 +240,28 @@ Partial Friend Class Formexport
 		If File.Exists(s) = True Then
 			If File.Exists(Folder_TempOS & "\Attributes.xml") Then File.Delete(Folder_TempOS & "\Attributes.xml")
 
-			WartungsXMLName = System.IO.Path.GetTempPath
+			cspFolder = System.IO.Path.GetTempPath
 			' The trailing backslash is removed so the appended "\csp.ini" has a single separator.
-			If Microsoft.VisualBasic.Right(WartungsXMLName, 1) = "\" Then WartungsXMLName = Microsoft.VisualBasic.Left(WartungsXMLName, WartungsXMLName.Length - 1)
+			If Microsoft.VisualBasic.Right(cspFolder, 1) = "\" Then cspFolder = Microsoft.VisualBasic.Left(cspFolder, cspFolder.Length - 1)
 
-			If File.Exists(WartungsXMLName & "\csp.ini") Then File.Delete(WartungsXMLName & "\csp.ini")
+			If File.Exists(cspFolder & "\csp.ini") Then File.Delete(cspFolder & "\csp.ini")
 			' The generator is started without arguments, so these entries must be written before
 			' it starts. They name the export file, template, output folder, attribute file and
 			' reference folder.
-			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "Runtime", "")
-			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autorun", s)
-			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autovorlage", getName())
-			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autopfad", Folder_TempOS)
-			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autoprj", Folder_TempOS & "\Attributes.xml")
-			INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autoref", Folder_TempOS & "\Referenz")
+			INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "Runtime", "")
+			INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "autorun", s)
+			INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "autovorlage", getName())
+			INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "autopfad", Folder_TempOS)
+			INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "autoprj", Folder_TempOS & "\Attributes.xml")
+			INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "autoref", Folder_TempOS & "\Referenz")
 
 			' DE maps to 1, FR to 3, and any other language to 2.
 			If LanguageID.ToLower = "DE".ToLower Then
-				INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "1")
+				INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "autolanguage", "1")
 			ElseIf LanguageID.ToLower = "FR".ToLower Then
-				INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "3")
+				INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "autolanguage", "3")
 			Else
-				INIunicodeDirect.DirectWrite(WartungsXMLName & "\csp.ini", "ListenGenerator", "autolanguage", "2")
+				INIunicodeDirect.DirectWrite(cspFolder & "\csp.ini", "ListenGenerator", "autolanguage", "2")
 			End If
 
 			' Header values come from the csp.ini under LG_Prg, not the one just written to the

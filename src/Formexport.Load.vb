@@ -45,7 +45,7 @@ Partial Friend Class Formexport
         Me.Text = LanguageAttribute(43).ToString & " " & AVAattribute(90).ToString.Replace("ONORM", "ÖNORM")
         B_Save.Text = LanguageAttribute(62).ToString
         B_Cancel.Text = LanguageAttribute(63).ToString
-        B_Disser.Text = LanguageAttribute(122).ToString
+        B_ErrorList.Text = LanguageAttribute(122).ToString
 
         L100.Text = LanguageAttribute(49).ToString
         L101.Text = LanguageAttribute(108).ToString
@@ -220,13 +220,13 @@ Partial Friend Class Formexport
         L115.Top = L114.Top + T110.Height - 1
         L115.Left = yV
 
-        L116.Top = L115.Top + T110.Height - 1                                      ' immer disseramen
+        L116.Top = L115.Top + T110.Height - 1
         L116.Left = yV
 
-        L117.Top = L116.Top + T110.Height - 1                                      ' immer disseramen
+        L117.Top = L116.Top + T110.Height - 1
         L117.Left = yV
 
-        L118.Top = L117.Top + T110.Height - 1                                      ' immer disseramen
+        L118.Top = L117.Top + T110.Height - 1
         L118.Left = yV
 
         L118.Visible = True
@@ -439,9 +439,9 @@ Partial Friend Class Formexport
         B_Save.Left = D_Save.Left + 1 - B_Save.Width
         B_Save.BringToFront()
 
-        B_Disser.Top = B_Cancel.Top
-        B_Disser.Left = B_Save.Left - yV - B_Disser.Width
-        B_Disser.BringToFront()
+        B_ErrorList.Top = B_Cancel.Top
+        B_ErrorList.Left = B_Save.Left - yV - B_ErrorList.Width
+        B_ErrorList.BringToFront()
 
         '//----( Positionierung und Groeße des User-Forms )--------------------------------------------------------------------+
         Me.Width = Me.Width - Me.ClientRectangle.Width + yV + pan_GAEB.Width + yV
@@ -504,13 +504,13 @@ Partial Friend Class Formexport
         ' Nur die wichtigsten Werte einlesen, rest passiert beim drucken
         ReadInfos = False                                                   ' Startwerte in DataGrid eintragen
 
-        '//----( Panel Dissertation ausrichten )---------------------------------------------------------------------+
+        '//----( Panel ErrorFrame ausrichten )---------------------------------------------------------------------+
         Dim t As Integer = (L112.Top - (L111.Top + L111.Height)) / 2
-        Disser.Top = L112.Top - t
-        Disser.Left = yV / 2
-        ' Disser spans the rows L112 to L114, ending t pixels above L115.
-        Disser.Height = L115.Top - t - Disser.Top                               ' = Abstand zwischen Thematik und Leistungssumme
-        Disser.Width = pan_GAEB.Width - yV - (yV / 2)
+        ErrorFrame.Top = L112.Top - t
+        ErrorFrame.Left = yV / 2
+        ' ErrorFrame spans the rows L112 to L114, ending t pixels above L115.
+        ErrorFrame.Height = L115.Top - t - ErrorFrame.Top                               ' = Abstand zwischen Thematik und Leistungssumme
+        ErrorFrame.Width = pan_GAEB.Width - yV - (yV / 2)
 
         ' When labels are missing, L112-L114 and T113 are replaced by X112-X114, which share their
         ' text and position from above.
@@ -518,7 +518,7 @@ Partial Friend Class Formexport
             Info2.ForeColor = Color.Red : Info3.ForeColor = Color.Red
             Label2.ForeColor = Color.Red : Label3.ForeColor = Color.Red
 
-            Disser.Visible = True
+            ErrorFrame.Visible = True
 
             L112.Visible = False                                                ' Vorlage L112 etc ausblenden
             L113.Visible = False                                                ' und doppelte Labels L112-115 ausblenden
@@ -535,7 +535,7 @@ Partial Friend Class Formexport
             Label4.Text = LanguageAttribute(121).ToString
             Label4.Visible = True
 
-            B_Disser.Visible = True
+            B_ErrorList.Visible = True
         End If
 
     End Sub

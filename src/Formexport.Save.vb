@@ -11,14 +11,14 @@ Partial Friend Class Formexport
         Dim strParam As String
         Dim numZ As Integer
         Dim OK As Boolean
-        Dim tempDateiname As String
+        Dim tempStruktur As String
 
         strTemp = AVAattribute(30).ToString
         strParam = AVAattribute(29).ToString
 
         numZ = 0
         OK = True
-        tempDateiname = ""
+        tempStruktur = ""
 
         ' The four GAEB flags are only assigned in this branch. For ONORM they keep whatever
         ' values they already held.
@@ -29,21 +29,21 @@ Partial Friend Class Formexport
                 If Mid(strParam, v, 1).ToLower = "I".ToLower Then numZ += 1
             Next
             OK = True
-            tempDateiname = strTemp
-            tempDateiname = Replace(tempDateiname, ".", "", , , CompareMethod.Text)
-            tempDateiname = Replace(tempDateiname, " ", "", , , CompareMethod.Text)
-            If tempDateiname = "" Then OK = False
+            tempStruktur = strTemp
+            tempStruktur = Replace(tempStruktur, ".", "", , , CompareMethod.Text)
+            tempStruktur = Replace(tempStruktur, " ", "", , , CompareMethod.Text)
+            If tempStruktur = "" Then OK = False
             ' DA11 allows at most 9 characters: the scheme without dots and spaces, plus one for
             ' each "i" in the parameter string. For example, "11.22.333.P" becomes "1122333P" (8),
             ' and one "i" makes 9, which still passes.
-            If tempDateiname.Length + numZ > 9 Then OK = False
-            For v = 1 To tempDateiname.Length
+            If tempStruktur.Length + numZ > 9 Then OK = False
+            For v = 1 To tempStruktur.Length
                 ' Only 1, 2, 3 and P (either case) may appear in a DA11 scheme. Any other
                 ' character, including 4, fails it.
-                If Mid(tempDateiname, v, 1).ToLower = "1".ToLower Then
-                ElseIf Mid(tempDateiname, v, 1).ToLower = "2".ToLower Then
-                ElseIf Mid(tempDateiname, v, 1).ToLower = "3".ToLower Then
-                ElseIf Mid(tempDateiname, v, 1).ToLower = "P".ToLower Then
+                If Mid(tempStruktur, v, 1).ToLower = "1".ToLower Then
+                ElseIf Mid(tempStruktur, v, 1).ToLower = "2".ToLower Then
+                ElseIf Mid(tempStruktur, v, 1).ToLower = "3".ToLower Then
+                ElseIf Mid(tempStruktur, v, 1).ToLower = "P".ToLower Then
                 Else
                     OK = False
                 End If
@@ -51,18 +51,18 @@ Partial Friend Class Formexport
             tabDA11 = OK
 
             OK = True
-            tempDateiname = strTemp
-            tempDateiname = Replace(tempDateiname, ".", "", , , CompareMethod.Text)
-            tempDateiname = Replace(tempDateiname, " ", "", , , CompareMethod.Text)
-            If tempDateiname = "" Then OK = False
+            tempStruktur = strTemp
+            tempStruktur = Replace(tempStruktur, ".", "", , , CompareMethod.Text)
+            tempStruktur = Replace(tempStruktur, " ", "", , , CompareMethod.Text)
+            If tempStruktur = "" Then OK = False
             ' DA11s allows 14 characters by the same count and also accepts 4.
-            If tempDateiname.Length + numZ > 14 Then OK = False
-            For v = 1 To tempDateiname.Length
-                If Mid(tempDateiname, v, 1).ToLower = "1".ToLower Then
-                ElseIf Mid(tempDateiname, v, 1).ToLower = "2".ToLower Then
-                ElseIf Mid(tempDateiname, v, 1).ToLower = "3".ToLower Then
-                ElseIf Mid(tempDateiname, v, 1).ToLower = "4".ToLower Then
-                ElseIf Mid(tempDateiname, v, 1).ToLower = "P".ToLower Then
+            If tempStruktur.Length + numZ > 14 Then OK = False
+            For v = 1 To tempStruktur.Length
+                If Mid(tempStruktur, v, 1).ToLower = "1".ToLower Then
+                ElseIf Mid(tempStruktur, v, 1).ToLower = "2".ToLower Then
+                ElseIf Mid(tempStruktur, v, 1).ToLower = "3".ToLower Then
+                ElseIf Mid(tempStruktur, v, 1).ToLower = "4".ToLower Then
+                ElseIf Mid(tempStruktur, v, 1).ToLower = "P".ToLower Then
                 Else
                     OK = False
                 End If
@@ -70,21 +70,21 @@ Partial Friend Class Formexport
             tabDA11s = OK
 
             OK = True
-            tempDateiname = strTemp
-            tempDateiname = Replace(tempDateiname, ".", "", , , CompareMethod.Text)
-            tempDateiname = Replace(tempDateiname, " ", "", , , CompareMethod.Text)
+            tempStruktur = strTemp
+            tempStruktur = Replace(tempStruktur, ".", "", , , CompareMethod.Text)
+            tempStruktur = Replace(tempStruktur, " ", "", , , CompareMethod.Text)
             ' DA12 and X31 only require a non-empty scheme within the 14-character count. Any
             ' characters are allowed.
-            If tempDateiname = "" Then OK = False
-            If tempDateiname.Length + numZ > 14 Then OK = False
+            If tempStruktur = "" Then OK = False
+            If tempStruktur.Length + numZ > 14 Then OK = False
             tabDA12 = OK
 
             OK = True
-            tempDateiname = strTemp
-            tempDateiname = Replace(tempDateiname, ".", "", , , CompareMethod.Text)
-            tempDateiname = Replace(tempDateiname, " ", "", , , CompareMethod.Text)
-            If tempDateiname = "" Then OK = False
-            If tempDateiname.Length + numZ > 14 Then OK = False
+            tempStruktur = strTemp
+            tempStruktur = Replace(tempStruktur, ".", "", , , CompareMethod.Text)
+            tempStruktur = Replace(tempStruktur, " ", "", , , CompareMethod.Text)
+            If tempStruktur = "" Then OK = False
+            If tempStruktur.Length + numZ > 14 Then OK = False
             tabX31 = OK
 
 
@@ -136,26 +136,26 @@ Partial Friend Class Formexport
         Handles T110.TextChanged, T109.TextChanged, T108.TextChanged, T106.TextChanged, T105.TextChanged, T104.TextChanged, T103.TextChanged, T102.TextChanged, T107.TextChanged
         On Error Resume Next
         If ReadInfos Then Exit Sub
-        Dim jo As TextBox = TryCast(sender, TextBox)
-        SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, jo.Text)
+        Dim tb As TextBox = TryCast(sender, TextBox)
+        SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, tb.Tag.ToString, tb.Text)
     End Sub
 
     Private Sub CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles L113.CheckedChanged, L112.CheckedChanged, L111.CheckedChanged, L110.CheckedChanged, L109.CheckedChanged, L108.CheckedChanged, L107.CheckedChanged, L106.CheckedChanged, L105.CheckedChanged, L104.CheckedChanged, L103.CheckedChanged, L102.CheckedChanged, L115.CheckedChanged, L114.CheckedChanged, L116.CheckedChanged, L117.CheckedChanged, L118.CheckedChanged
         On Error Resume Next
         If ReadInfos Then Exit Sub
-        Dim jo As CheckBox = TryCast(sender, CheckBox)
-        If jo.Name = L116.Name Then
-            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
+        Dim cb As CheckBox = TryCast(sender, CheckBox)
+        If cb.Name = L116.Name Then
+            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, cb.Tag.ToString, IIf(cb.Checked, "1", "0"))
             ' L116 and L117 are kept opposite, but only L116 is stored. Changing L117 flips L116,
             ' which raises this handler again and writes L116's value.
             L117.Checked = Not L116.Checked
-        ElseIf jo.Name = L117.Name Then
+        ElseIf cb.Name = L117.Name Then
             L116.Checked = Not L117.Checked
-        ElseIf jo.Name = L111.Name Then
+        ElseIf cb.Name = L111.Name Then
             ' ReadInfos is raised so that unchecking the partner box does not re-enter this
             ' handler. That is why the partner's "0" is written here explicitly.
             ReadInfos = True
-            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
+            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, cb.Tag.ToString, IIf(cb.Checked, "1", "0"))
             If L111.Checked Then
                 L114.Checked = False
                 SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, L114.Tag.ToString, "0")
@@ -164,9 +164,9 @@ Partial Friend Class Formexport
             ' Under On Error Resume Next this line still runs after a failure above, so the flag
             ' is always cleared again.
             ReadInfos = False
-        ElseIf jo.Name = L114.Name Then
+        ElseIf cb.Name = L114.Name Then
             ReadInfos = True
-            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
+            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, cb.Tag.ToString, IIf(cb.Checked, "1", "0"))
             If L114.Checked Then
                 L111.Checked = False
                 SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, L111.Tag.ToString, "0")
@@ -174,7 +174,7 @@ Partial Friend Class Formexport
             GAEBCheckValues()
             ReadInfos = False
         Else
-            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, jo.Tag.ToString, IIf(jo.Checked, "1", "0"))
+            SettingsREG.CreateValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\MuM\QTO\" & RegType, cb.Tag.ToString, IIf(cb.Checked, "1", "0"))
             GAEBCheckValues()
         End If
 
@@ -190,7 +190,7 @@ Partial Friend Class Formexport
         Close()
     End Sub
 
-    Private Sub B_Disser_Click(ByVal sender As Object, ByVal e As EventArgs) Handles B_Disser.Click
+    Private Sub B_ErrorList_Click(ByVal sender As Object, ByVal e As EventArgs) Handles B_ErrorList.Click
         On Error Resume Next
         tab_00.Focus()
         Dim tempSaveFile As String = ""
@@ -200,9 +200,9 @@ Partial Friend Class Formexport
         ' still open stays, and the next number is tried. If all fail, the name with 99 is used.
         For A = 0 To 99
             If A = 0 Then
-                tempSaveFile = Folder_TempOS & "\" & B_Disser.Text & ".xml"
+                tempSaveFile = Folder_TempOS & "\" & B_ErrorList.Text & ".xml"
             Else
-                tempSaveFile = Folder_TempOS & "\" & B_Disser.Text & A & ".xml"
+                tempSaveFile = Folder_TempOS & "\" & B_ErrorList.Text & A & ".xml"
             End If
             If File.Exists(tempSaveFile) Then File.Delete(tempSaveFile)
             If Not File.Exists(tempSaveFile) Then Exit For
@@ -219,14 +219,14 @@ Partial Friend Class Formexport
             _ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelTEXT, LanguageAttribute(127).ToString, 1, "")
             _ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.ExcelXEND)
 
-            Dim mots As String()
+            Dim fields As String()
             For Each entry As KeyValuePair(Of String, String) In ErrorLabelQuantityList
                 ' Each error entry holds tab-separated fields. Every field becomes its own text
                 ' cell in one row.
-                mots = Split(entry.Value.ToString, vbTab, , CompareMethod.Text)
+                fields = Split(entry.Value.ToString, vbTab, , CompareMethod.Text)
                 _ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelXNEW)
-                For C = 0 To UBound(mots)
-                    _ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelTEXT, mots(C).ToString)
+                For C = 0 To UBound(fields)
+                    _ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.excelTEXT, fields(C).ToString)
                 Next
                 _ExcelXML.ExcelxmlZEILE(_ExcelXML.ExcelZellenTyp.ExcelXEND)
             Next
@@ -287,24 +287,24 @@ Partial Friend Class Formexport
             ' File extension from the tag, with "da" shortened to "d": "DA11" gives "d11", "DA11s"
             ' gives "d11s", "X31" gives "x31".
             Dim Type = Aktiv.Tag.ToString.ToLower.Replace("da", "d")
-            Dim xls As SaveFileDialog
-            xls = New SaveFileDialog
-            xls.OverwritePrompt = True
-            xls.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
-            If Directory.Exists(AVAattribute(92)) Then xls.InitialDirectory = AVAattribute(92)
+            Dim saveDialog As SaveFileDialog
+            saveDialog = New SaveFileDialog
+            saveDialog.OverwritePrompt = True
+            saveDialog.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
+            If Directory.Exists(AVAattribute(92)) Then saveDialog.InitialDirectory = AVAattribute(92)
 
 
             If Aktiv.Tag.ToString.ToLower = "MS-Excel".ToLower Then
-                xls.DefaultExt = "xml"
-                xls.Title = "MS Excel"
-                xls.Filter = xls.Title & " (*.xml)|*.xml"
+                saveDialog.DefaultExt = "xml"
+                saveDialog.Title = "MS Excel"
+                saveDialog.Filter = saveDialog.Title & " (*.xml)|*.xml"
             Else
-                xls.DefaultExt = Aktiv.Tag.ToString.ToLower
-                xls.Title = "REB-VB 23.003"
-                xls.Filter = xls.Title & " (*." & Type & ")|*." & Type
+                saveDialog.DefaultExt = Aktiv.Tag.ToString.ToLower
+                saveDialog.Title = "REB-VB 23.003"
+                saveDialog.Filter = saveDialog.Title & " (*." & Type & ")|*." & Type
             End If
-            If xls.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-                SaveFile = xls.FileName
+            If saveDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
+                SaveFile = saveDialog.FileName
                 ' Appends the extension when the chosen name does not already end with it,
                 ' ignoring case.
                 If Strings.Right(SaveFile, Type.Length + 1).ToLower <> "." & Type.ToLower Then SaveFile += "." & Type

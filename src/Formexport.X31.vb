@@ -37,7 +37,7 @@ Partial Class Formexport
         Dim Doc_Node_BoQInfo As XmlNode
         Dim Doc_Node_BoQBody As XmlNode
         Dim Doc_Node_BoQBkdn As XmlNode
-        Dim Doc_UOMa_Last As String = ""
+        Dim lastPosItem As String = ""
 
         Dim Doc_Node_Apd As XmlNode
         Dim B_Blatt As String
@@ -244,14 +244,14 @@ Partial Class Formexport
                 If row_BoQ.Item("Qnt") <> 0 OrElse (row_BoQ.Item("Qnt") = 0 AndAlso L115.Checked = True) Then
                     B_Text = GAEB_PosString(row_BoQ.Item("Code").ToString.Trim, 0)
                     ' The sheet step is 0 while the position text stays the same and expSprung
-                    ' once it changes. Doc_UOMa_Last carries the previous position across all
+                    ' once it changes. lastPosItem carries the previous position across all
                     ' rows.
-                    If Doc_UOMa_Last = "" Or Doc_UOMa_Last.Trim = B_Text.Trim Then
+                    If lastPosItem = "" Or lastPosItem.Trim = B_Text.Trim Then
                         B_Blatt = GAEB_BlattNr(0)
                     Else
                         B_Blatt = GAEB_BlattNr(expSprung)
                     End If
-                    Doc_UOMa_Last = B_Text.Trim
+                    lastPosItem = B_Text.Trim
                     Doc_Node_Item = Exp_X31Item_Structure(xmlDoc, Doc_Node_BoQ, row_BoQ.Item("Code").ToString, row_BoQ.Item("WBSKey").ToString)
                     Node_Menge = XML_setNode(xmlDoc, Doc_Node_Item, "QDetermItem", "")
                     Node_Menge = XML_setNode(xmlDoc, Node_Menge, "QTakeoff", "")
@@ -263,12 +263,12 @@ Partial Class Formexport
             Else
                 If row_BoQ.Item("Qnt") = 0 AndAlso L115.Checked = True Then
                     B_Text = GAEB_PosString(row_BoQ.Item("Code").ToString.Trim, 0)
-                    If Doc_UOMa_Last = "" Or Doc_UOMa_Last.Trim = B_Text.Trim Then
+                    If lastPosItem = "" Or lastPosItem.Trim = B_Text.Trim Then
                         B_Blatt = GAEB_BlattNr(0)
                     Else
                         B_Blatt = GAEB_BlattNr(expSprung)
                     End If
-                    Doc_UOMa_Last = B_Text.Trim
+                    lastPosItem = B_Text.Trim
                     Doc_Node_Item = Exp_X31Item_Structure(xmlDoc, Doc_Node_BoQ, row_BoQ.Item("Code").ToString, row_BoQ.Item("WBSKey").ToString)
                     Node_Menge = XML_setNode(xmlDoc, Doc_Node_Item, "QDetermItem", "")
                     Node_Menge = XML_setNode(xmlDoc, Node_Menge, "QTakeoff", "")
@@ -316,12 +316,12 @@ Partial Class Formexport
                                 ' Only entries from index 1 onward are written as info lines.
                                 If UBound(SoTxZeileX, 1) > 0 Then
                                     For B = 1 To UBound(SoTxZeileX, 1)
-                                        If Doc_UOMa_Last = "" Or Doc_UOMa_Last.Trim = B_Text.Trim Then
+                                        If lastPosItem = "" Or lastPosItem.Trim = B_Text.Trim Then
                                             B_Blatt = GAEB_BlattNr(0)
                                         Else
                                             B_Blatt = GAEB_BlattNr(expSprung)
                                         End If
-                                        Doc_UOMa_Last = B_Text.Trim
+                                        lastPosItem = B_Text.Trim
                                         Doc_Node_NodeFormat = XML_setNode(xmlDoc, Doc_Node_Item, "QDetermItem", "")
                                         Doc_Node_NodeFormat = XML_setNode(xmlDoc, Doc_Node_NodeFormat, "QTakeoff", "")
                                         ' Layout: 12 spaces, "*", the text padded to 56, the sheet
@@ -332,12 +332,12 @@ Partial Class Formexport
                                 End If
                             End If
                         Next
-                        If Doc_UOMa_Last = "" Or Doc_UOMa_Last.Trim = B_Text.Trim Then
+                        If lastPosItem = "" Or lastPosItem.Trim = B_Text.Trim Then
                             B_Blatt = GAEB_BlattNr(0)
                         Else
                             B_Blatt = GAEB_BlattNr(expSprung)
                         End If
-                        Doc_UOMa_Last = B_Text.Trim
+                        lastPosItem = B_Text.Trim
                         Doc_Node_BoQCtgy = XML_setNode(xmlDoc, Doc_Node_Item, "QDetermItem", "")
                         Doc_Node_BoQCtgy = XML_setNode(xmlDoc, Doc_Node_BoQCtgy, "QTakeoff", "")
                         SoTxZeileXTitle = ""
@@ -420,7 +420,7 @@ eFehler:
         NodeItemList = Nothing
         DU_BoQCtgy = Nothing
         WBS_key = ""
-        Dim itemUOMa As String = ""
+        Dim parentMuM_Code As String = ""
         Dim itemUOMb As String = ""
 
         Try
@@ -433,12 +433,12 @@ eFehler:
                 For X = 0 To UBound(WBS, 1) - 1
                     WBS_key = WBS_key & "\BoQBody\BoQCtgy"
                     If X = 0 Then
-                        itemUOMa = WBS(X)
+                        parentMuM_Code = WBS(X)
                     Else
-                        itemUOMa = itemUOMa & "." & WBS(X)
+                        parentMuM_Code = parentMuM_Code & "." & WBS(X)
                     End If
                 Next
-                DU_BoQCtgy = XML_getNodeByAttrib(doc, WBS_key, "MuM_Code", itemUOMa)(0)
+                DU_BoQCtgy = XML_getNodeByAttrib(doc, WBS_key, "MuM_Code", parentMuM_Code)(0)
             End If
 
             ' An existing Itemlist is reused, so items of one category end up in a single list.

@@ -33,12 +33,12 @@ Partial Friend Class Formexport
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents PanelInfo As System.Windows.Forms.Panel
-    Friend WithEvents Disser As System.Windows.Forms.Panel
+    Friend WithEvents ErrorFrame As System.Windows.Forms.Panel
     Friend WithEvents X114 As System.Windows.Forms.CheckBox
     Friend WithEvents X113 As System.Windows.Forms.CheckBox
     Friend WithEvents X112 As System.Windows.Forms.CheckBox
     Friend WithEvents Label4 As System.Windows.Forms.Label
-    Friend WithEvents B_Disser As System.Windows.Forms.Button
+    Friend WithEvents B_ErrorList As System.Windows.Forms.Button
 
 
     Private SettingsREG As New INIRegistry ' Für das Einlesen der Infos von der Registry

@@ -201,13 +201,13 @@ Public Class MuMfunction
 				Dim Type1 As String, ID1 As String, NAME1 As String
 				Dim Encoding1 As String
 				Dim Align1 As String, Border1 As String, Hspace1 As String, Vspace1 As String, Width1 As String
-				Dim Sourcexx As String
+				Dim Source1 As String
 				' <image Name="image01.jpg" Type="image/png" ID="2" Encoding="base64">iVBOR... </image>
 				Type1 = Replace(_XML.XML_getAttributString(knoten, "Type", ""), "image/", "", , , CompareMethod.Text)
 
 				' The content and attributes are read first because RemoveAll clears both. The
 				' kept attributes are set again afterwards.
-				Sourcexx = knoten.InnerXml
+				Source1 = knoten.InnerXml
 				Encoding1 = _XML.XML_getAttributString(knoten, "Encoding", "")
 
 				Align1 = _XML.XML_getAttributString(knoten, "align", "")
@@ -248,7 +248,7 @@ Public Class MuMfunction
 				End If
 				' Only a path inside the temp folder gets a file deleted or written.
 				If nInFolder Then
-					AVAimageDecodeFile(Sourcexx, nFiledx)
+					AVAimageDecodeFile(Source1, nFiledx)
 				End If
 			End If
 			' A rewritten image has no children after RemoveAll, so recursion only goes into other

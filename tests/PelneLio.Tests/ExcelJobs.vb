@@ -85,8 +85,8 @@ Public Class ExcelJobs
         Dim cells As List(Of String())
         Try
             Assert.Equal(Color.Red, form.Info3.ForeColor)
-            Assert.True(form.B_Disser.Visible)
-            form.B_Disser.PerformClick()
+            Assert.True(form.B_ErrorList.Visible)
+            form.B_ErrorList.PerformClick()
             cells = Rows(Opened(record))
         Finally
             form.Close()
