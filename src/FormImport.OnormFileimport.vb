@@ -28,9 +28,7 @@ Partial Friend Class FormImport
                 If UniqueKEY <> "" Then
                     output = output & vbNewLine & LanguageAttribute(42) & vbNewLine & UniqueKEY
                 End If
-                ' 65600 = 64 (Information) + 65536 (MsgBoxSetForeground). This matches the flags
-                ' spelled out in the other branches.
-                MsgBox(output, 65600, "Nordwerk Interface: " & LanguageAttribute(65))
+                MsgBox(output, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "Nordwerk Interface: " & LanguageAttribute(65))
                 Exit Select
             ' Codes -6 to -1 share the same first two texts and differ only in the last
             ' LanguageAttribute index.

@@ -45,7 +45,7 @@ Partial Friend Class Formexport
         If IsNumeric(T101.Value) Then
             expSprung = Convert.ToInt32(T101.Value)
         End If
-        expBuchstabe = 65
+        expBuchstabe = Asc("A")
         FillEmptyTitle = ""
         If Not FillTitle = "" Then
             If L118.Visible AndAlso L118.Checked Then

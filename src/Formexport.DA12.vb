@@ -35,7 +35,7 @@ Partial Friend Class Formexport
 
         expSprung = 10
         If IsNumeric(T101.Value) Then expSprung = CInt(T101.Value)
-        expBuchstabe = 65
+        expBuchstabe = Asc("A")
         FillEmptyTitle = ""
         If Not FillTitle = "" AndAlso L118.Visible AndAlso L118.Checked Then FillEmptyTitle = Strings.Left(FillTitle, 1)
 

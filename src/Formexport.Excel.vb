@@ -224,7 +224,7 @@ Partial Friend Class Formexport
 			If File.Exists(s) = False Then Exit For
 		Next
 		If File.Exists(s) Then
-			MsgBox(LanguageAttribute(22).ToString & vbNewLine & s, 65600, "MuM Interface: " & LanguageAttribute(65))
+			MsgBox(LanguageAttribute(22).ToString & vbNewLine & s, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MuM Interface: " & LanguageAttribute(65))
 			Exit Sub
 		End If
 
@@ -233,7 +233,7 @@ Partial Friend Class Formexport
 		FormEnable()
 
 		If iAnz = 0 Then
-			MsgBox(LanguageAttribute(75).ToString, 65600, "MuM Interface: " & LanguageAttribute(65))
+			MsgBox(LanguageAttribute(75).ToString, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MuM Interface: " & LanguageAttribute(65))
 			Exit Sub
 		End If
 

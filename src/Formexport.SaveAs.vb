@@ -95,7 +95,7 @@ Partial Friend Class Formexport
             ' not be deleted and the export stops.
             If File.Exists(Folder_Temp & "\Report.xml") Then File.Delete(Folder_Temp & "\Report.xml")
             If File.Exists(Folder_Temp & "\Report.xml") Then
-                MsgBox(LanguageAttribute(22).ToString & vbCrLf & Folder_Temp & "\Report.xml", 65600, "ValvoZa Interface: " & LanguageAttribute(65))
+                MsgBox(LanguageAttribute(22).ToString & vbCrLf & Folder_Temp & "\Report.xml", MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "ValvoZa Interface: " & LanguageAttribute(65))
                 Return
             End If
         ElseIf Aktiv.Tag.ToString.ToLower = "X31".ToLower Then
@@ -125,7 +125,7 @@ Partial Friend Class Formexport
                 File.Delete(myFiles)
             End If
             If (File.Exists(myFiles)) Then
-                MsgBox(LanguageAttribute(22).ToString & vbCrLf & myFiles, 65600, "ValvoZa Interface: " & LanguageAttribute(65))
+                MsgBox(LanguageAttribute(22).ToString & vbCrLf & myFiles, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "ValvoZa Interface: " & LanguageAttribute(65))
                 Return
             End If
         Else
@@ -154,10 +154,10 @@ Partial Friend Class Formexport
         ' Below zero means the sheet limit was passed. Zero shows message 75 and also results
         ' when no format matched or the export ended on an error.
         If value < 0 Then
-            MsgBox(LanguageAttribute(83).ToString, 65600, "ValvoZa Interface: " & LanguageAttribute(65))
+            MsgBox(LanguageAttribute(83).ToString, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "ValvoZa Interface: " & LanguageAttribute(65))
             Return
         ElseIf value = 0 Then
-            MsgBox(LanguageAttribute(75).ToString, 65600, "ValvoZa Interface: " & LanguageAttribute(65))
+            MsgBox(LanguageAttribute(75).ToString, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "ValvoZa Interface: " & LanguageAttribute(65))
 
         Else
             If iTAG = 1 Then

@@ -66,7 +66,7 @@ Partial Class Formexport
         If IsNumeric(T100.Value) = True Then expZeile = CType(T100.Value, Int32)
         expSprung = 10
         If IsNumeric(T101.Value) = True Then expSprung = CType(T101.Value, Int32)
-        expBuchstabe = 65
+        expBuchstabe = Asc("A")
         FillEmptyTitle = ""
         If FillTitle <> "" Then
             If L118.Visible = True Then
