@@ -142,8 +142,6 @@ Partial Friend Class FormImport
             Info.Tag = LanguageAttribute(77).ToString : Info.Text = Info.Tag.ToString + " ..." : Info.Refresh()
 
             Dim xSW As New System.IO.StreamWriter(Folder_Temp + "\GAEBread.xml")
-            Dim nSW As Boolean = True
-            Dim nSWmerk As String = ""
             For Each nText As String In lines
                 xSW.WriteLine(nText)
             Next

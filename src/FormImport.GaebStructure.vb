@@ -421,7 +421,7 @@ Partial Friend Class FormImport
                 Dim xTime As String = _XML.XML_getValueString(nDoc, "GAEB\GAEBInfo\Time", _XML.XML_Attribut.InnerText, "")
                 If AVAattribute(17) <> "" AndAlso xTime <> "" Then
                     ' Date and time are joined with three spaces only when both are present.
-                    AVAattribute(17) = AVAattribute(17) & "   " & _XML.XML_getValueString(nDoc, "GAEB\GAEBInfo\Time", _XML.XML_Attribut.InnerText, "")
+                    AVAattribute(17) = AVAattribute(17) & "   " & xTime
                 End If
 
 
@@ -447,19 +447,13 @@ Partial Friend Class FormImport
 
                         Dim xTyp As String
                         Dim xBkdnType As String
-                        Dim xLabel As String
                         Dim xLength As String
-                        Dim xNum As String
-                        Dim xAlignment As String
 
 
                         xBkdnType = ""
 
                         xTyp = _XML.XML_getValueString(xNode, "Type", _XML.XML_Attribut.InnerText, "")
-                        xLabel = _XML.XML_getValueString(xNode, "LblBoQBkdn", _XML.XML_Attribut.InnerText, "")
                         xLength = _XML.XML_getValueString(xNode, "Length", _XML.XML_Attribut.InnerText, "0")
-                        xNum = _XML.XML_getValueString(xNode, "Num", _XML.XML_Attribut.InnerText, "")
-                        xAlignment = _XML.XML_getValueString(xNode, "Alignment", _XML.XML_Attribut.InnerText, "")
 
                         '----------Kodierungs-Struktur-------------
                         '"A" Numerisch

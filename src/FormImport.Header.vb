@@ -172,7 +172,7 @@ Partial Friend Class FormImport
             testValue = FormatNumber(Val("1.00"), 2, TriState.UseDefault, TriState.UseDefault, TriState.True)
             ' The separator is the second character, right after the leading 1.
             testValue = Mid(testValue, 2, 1)
-            Return CStr(testValue)
+            Return testValue
         End If
     End Function
     ''' <summary>

@@ -8,9 +8,6 @@ Imports syrora.RalviRio.clsGAEBelement
 Partial Friend Class FormImport
     Inherits System.Windows.Forms.Form
 
-#Region "  Variable Import "
-#End Region
-
     ''' <summary>
     ''' Returns 1 on success. Returns -1 or -2 if a temporary file is missing, and -3, -4 or -5 for
     ''' the results 0, -1 and -2 of ONORMeinlesen. Returns -7 if any WBS or KEY value was collected,
@@ -95,8 +92,6 @@ Partial Friend Class FormImport
             Me.Info.Refresh()
 
             Dim writeXML As New StreamWriter(Folder_Temp & "\ONORMread.xml")
-            Dim ersterKnoten As Boolean = True
-            Dim vorherigerKnoten As String = ""
             For Each nZeile As String In readXMLtxt
                 writeXML.WriteLine(nZeile)
             Next

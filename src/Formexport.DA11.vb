@@ -118,7 +118,7 @@ Partial Friend Class Formexport
                     'Vorschlag Nummer:0..999 immer 3stellig fuellen
                     '(Variantennummer, wenn Varianten-Position vorhanden)
 
-                    AVATitel = Strings.Left(CType(T102, TextBox).Text, 9)
+                    AVATitel = Strings.Left(T102.Text, 9)
                     AVATitel += New String(Chr(32), 9 - AVATitel.Length)
                     AnzString += AVATitel
                     AnzString += Chr(32) '33

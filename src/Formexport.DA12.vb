@@ -4,9 +4,6 @@ Imports System.IO.StreamWriter
 Partial Friend Class Formexport
     Inherits System.Windows.Forms.Form
 
-#Region "Eigenschaften / variablen.."
-#End Region
-
 #Region "EXPORT FUNKTIONEN"
 
     Private Function Exp_DA12(ByVal nFile As String) As Integer

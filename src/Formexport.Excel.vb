@@ -111,12 +111,8 @@ Partial Friend Class Formexport
 		Dim anz As Integer = 0
 		Dim _Return As String
 		Dim i As Integer
-		Dim j As Integer
 		Dim u As Integer
-		Dim k As Integer
-		Dim l As Integer
 		Dim nRowCount As Integer
-		Dim _dt As DataTable
 		On Error Resume Next
 
 		_Return = ""
@@ -343,10 +339,9 @@ Partial Friend Class Formexport
 			Dim startInfo As New ProcessStartInfo()
 			startInfo.FileName = LG_Prg & "\AddOn\lg.exe"
 			startInfo.Arguments = ""
-			Dim proLG As Process
 			startInfo.UseShellExecute = True
 			startInfo.WindowStyle = ProcessWindowStyle.Normal
-			proLG = Process.Start(startInfo)
+			Process.Start(startInfo)
 		End If
 
 	End Sub
@@ -367,10 +362,9 @@ Partial Friend Class Formexport
 				startInfoOpen.FileName = "excel.exe"
 				' The path is quoted so that spaces do not split it into several arguments.
 				startInfoOpen.Arguments = """" & s & """"
-				Dim proStartOpen As Process
 				startInfoOpen.UseShellExecute = True
 				startInfoOpen.WindowStyle = ProcessWindowStyle.Normal
-				proStartOpen = Process.Start(startInfoOpen)
+				Process.Start(startInfoOpen)
 
 			End If
 

@@ -233,7 +233,6 @@ Partial Friend Class Formexport
 
             Dim SaveFile As String = _ExcelXML.ExcelxmlENDE(PRGPath, True, False)
             If SaveFile <> "" Then
-                Dim myProcess As System.Diagnostics.Process
                 Dim myStartInfo As New System.Diagnostics.ProcessStartInfo()
                 ' With UseShellExecute, Windows resolves "excel.exe" through its registered
                 ' application path. The file name is quoted so paths with spaces stay one
@@ -242,7 +241,7 @@ Partial Friend Class Formexport
                 myStartInfo.Arguments = Chr(34) & SaveFile & Chr(34)
                 myStartInfo.UseShellExecute = True
                 myStartInfo.WindowStyle = ProcessWindowStyle.Normal
-                myProcess = System.Diagnostics.Process.Start(myStartInfo)
+                System.Diagnostics.Process.Start(myStartInfo)
             End If
         End If
     End Sub
@@ -347,13 +346,12 @@ Partial Friend Class Formexport
         Else
             If (Aktiv.Tag.ToString.ToLower = "MS-Excel".ToLower AndAlso File.Exists(Folder_Temp + "\" & "Report.xml")) _
             OrElse (Aktiv.Tag.ToString.ToLower = "Excel".ToLower AndAlso File.Exists(Folder_Temp + "\" & "Report.xml")) Then
-                Dim myProcess As System.Diagnostics.Process
                 Dim myStartInfo As New System.Diagnostics.ProcessStartInfo()
                 myStartInfo.FileName = "excel.exe"
                 myStartInfo.Arguments = Chr(34) & SaveFile & Chr(34)
                 myStartInfo.UseShellExecute = True
                 myStartInfo.WindowStyle = ProcessWindowStyle.Normal
-                myProcess = System.Diagnostics.Process.Start(myStartInfo)
+                System.Diagnostics.Process.Start(myStartInfo)
             End If
         End If
     End Sub

@@ -3,9 +3,6 @@ Imports System.IO
 Partial Friend Class Formexport
     Inherits System.Windows.Forms.Form
 
-#Region "Dim Deklarationen"
-
-#End Region
     'Benötigte Konstante definieren
     Private Const SRCCOPY As Integer = &HCC0020
 
@@ -166,7 +163,6 @@ Partial Friend Class Formexport
                 System.Diagnostics.Process.Start(myFiles)
             Else
                 If iTAG = 3 Or iTAG = 4 OrElse iTAG = 5 Then
-                    Dim p As System.Diagnostics.Process
                     ' Tag 3-->Notepad
                     ' Tag 4-->Browser
                     Dim startInfo As New System.Diagnostics.ProcessStartInfo
@@ -186,7 +182,7 @@ Partial Friend Class Formexport
                     startInfo.Arguments = """" & myFiles & """"
                     startInfo.UseShellExecute = True
                     startInfo.WindowStyle = ProcessWindowStyle.Normal
-                    p = System.Diagnostics.Process.Start(startInfo)
+                    System.Diagnostics.Process.Start(startInfo)
                 End If
             End If
         End If
@@ -221,8 +217,7 @@ Partial Friend Class Formexport
         myGraphics.Dispose()
 
         ' transparenz verleihen
-        Dim myNewImage2 As Image = myNewImage
-        myGraphics = Graphics.FromImage(myNewImage2)
+        myGraphics = Graphics.FromImage(myNewImage)
 
         Dim myBrush As New SolidBrush(Color.FromArgb(CInt(255 * nOpacity), 255, 255, 255))
         myGraphics.FillRectangle(myBrush, nForm.ClientRectangle)
@@ -231,6 +226,6 @@ Partial Friend Class Formexport
         myGraphics.Dispose()
 
         ' ergebnis liefern
-        Return myNewImage2
+        Return myNewImage
     End Function
 End Class

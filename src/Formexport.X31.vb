@@ -14,7 +14,6 @@ Partial Class Formexport
         '//INFO: https://www.gaeb.de/fileadmin/Dokumente/Publikationen/GAEB-Format_computerlesbar/2014-07/26_GAEB_DA_XML_-_DA31.pdf
         Dim Zaehler As Integer
         Dim B_Text As String
-        Dim Node_LV As XmlNode
         Dim Node_PosNr As XmlNode
         Dim Node_Menge As XmlNode
         Dim xmlDoc As XmlDocument
@@ -26,20 +25,15 @@ Partial Class Formexport
         Dim Doc_Node_GAEBInfo As XmlNode
         Dim Doc_Node_QtyDeter As XmlNode
         Dim Doc_Node_Root As XmlNode
-        Dim Doc_Node_Text As XmlNode
         Dim Doc_Node_NodeFormat As XmlNode
         Dim Doc_Node_Item As XmlNode
         Dim Doc_Node_GAEBInfo_SubNode As XmlNode
-        Dim Doc_Node_GAEBInfo_SubNode2 As XmlNode
         Dim Doc_ProgSystem As String
         Dim Doc_Node_BoQCtgy As XmlNode
         Dim Doc_Node_BoQ As XmlNode
-        Dim Doc_Node_BoQInfo As XmlNode
         Dim Doc_Node_BoQBody As XmlNode
-        Dim Doc_Node_BoQBkdn As XmlNode
         Dim lastPosItem As String = ""
 
-        Dim Doc_Node_Apd As XmlNode
         Dim B_Blatt As String
 
         Dim rows() As DataRow
@@ -55,7 +49,6 @@ Partial Class Formexport
         ' A failing statement from here on ends the export at eFehler below.
         On Error GoTo eFehler
         Zaehler = 0
-        SoTxZeileXTitle = ""
         SoTxZeileXTitle = ""
         BoQ_Code = ""
         BoQCtgyMuM_Code = ""
@@ -85,13 +78,11 @@ Partial Class Formexport
         Info.Refresh()
 
         xmlDoc = New XmlDocument
-        Node_LV = Nothing
         Node_Menge = Nothing
 
         '//=============================================================
         '//Root Node
         Doc_Node_Root = Nothing
-        Doc_Node_Text = Nothing
         Doc_Node_NodeFormat = Nothing
         Doc_Node_Item = Nothing
         Doc_Node_BoQCtgy = Nothing
@@ -130,7 +121,6 @@ Partial Class Formexport
         'PROJECT CUSTOMER Header OWN
         Dim SettingsName() As String
         Dim SettingsDATA() As String
-        Dim SettingsDATA_Work() As String
         Dim varA As Int32
         Dim varB As Int32
 
@@ -386,14 +376,13 @@ eFehler:
     Private Sub ProcessNode(ByVal nNode As XmlNode)
         Dim AttList As Integer
         Dim Node_Next As XmlNode
-        Dim ListNr As Integer
 
         On Error Resume Next
 
         If IsNothing(nNode.Attributes) = False Then
             For AttList = 0 To nNode.Attributes.Count - 1
                 If nNode.Attributes.Item(AttList).Name = "MuM_Code" Then
-                    'Attribute muss m?tgel?t werden wegen GuidFree
+                    'Attribute muss mitgelöscht werden wegen GuidFree
                     nNode.Attributes.RemoveAt(AttList)
                     Exit For
                 End If
@@ -421,7 +410,6 @@ eFehler:
         DU_BoQCtgy = Nothing
         WBS_key = ""
         Dim parentMuM_Code As String = ""
-        Dim itemUOMb As String = ""
 
         Try
             '//Ebenen

@@ -20,8 +20,7 @@ Module INIunicodeDirect
         On Error Resume Next
         Dim ret As Long = 0
         ' The conversion result is ignored, and the write is tried even after a failed check (-1).
-        Dim hel As Integer = convertANSI2UNICODE(nFileName)
-        hel.ToString()
+        convertANSI2UNICODE(nFileName)
         ' Returns the raw API result: nonzero on success, 0 on failure. It stays 0 when an error
         ' is swallowed.
         ret = WritePrivateProfileString(nSektion, nKey, nValue, nFileName)

@@ -30,12 +30,10 @@ Public Class MuMfunction
 		'<image Name="Zeichnung" Type="image/jpeg" Encoding="base64">iVBOR... </image>
 		Dim tmp_Path As String = ""
 		Dim TextLongHTML As String = ""
-		Dim objINIrem As New INIunicode("")
 		Dim objREG As New INIRegistry
 		Try
-			Dim objREG1 As New INIRegistry
 			' Shows at most the first 100 characters. Any registry or dialog error is ignored.
-			If objREG1.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", "Debug_Function", "").Trim = "1" Then
+			If objREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", "Debug_Function", "").Trim = "1" Then
 				Call MsgBox("ID: " & nID & vbNewLine & "TmpPath: " & nTmpPath & vbNewLine & "TextLongXML: " & Left(nTextLongXML, 100) & "...", MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "ValvoZa Interface: Convert_TextLongXML2HTML")
 			End If
 		Catch ex As Exception
@@ -45,7 +43,7 @@ Public Class MuMfunction
 		Try
 			Folder_Temp = nTmpPath
 			If Directory.Exists(Folder_Temp) = False Then
-				Folder_Temp = Path.GetTempPath.TrimEnd("\"c).TrimEnd("\"c)
+				Folder_Temp = Path.GetTempPath.TrimEnd("\"c)
 				Folder_Temp += "\PelneLio"
 				If Directory.Exists(Folder_Temp) = False Then
 					Call Directory.CreateDirectory(Folder_Temp)
@@ -84,7 +82,6 @@ Public Class MuMfunction
 			' Registry style settings apply only when PelneLio.cul is next to the dll. Otherwise
 			' the defaults Arial 10pt and margins 0/5pt stay.
 			If File.Exists(Path.Combine(tmp_Path, "PelneLio.cul")) = True Then
-				objINIrem.Pfad = Path.Combine(tmp_Path, "PelneLio.cul")
 				Dim tmpVal As String = ""
 				tmpVal = objREG.QueryValue(INIRegistry.ERegistryPossibleRoots.HKEY_CURRENT_USER, "Software\ValvoZa\QTO", "HTML_FontFace", "").Trim
 				If tmpVal <> "" Then htmlFontFace = tmpVal
@@ -198,8 +195,7 @@ Public Class MuMfunction
 		For Each knoten As XmlNode In nNode
 			If knoten.Name.ToString.ToLower = "Image".ToLower Then
 				ImageCounter += 1
-				Dim Type1 As String, ID1 As String, NAME1 As String
-				Dim Encoding1 As String
+				Dim Type1 As String, NAME1 As String
 				Dim Align1 As String, Border1 As String, Hspace1 As String, Vspace1 As String, Width1 As String
 				Dim Source1 As String
 				' <image Name="image01.jpg" Type="image/png" ID="2" Encoding="base64">iVBOR... </image>
@@ -208,7 +204,6 @@ Public Class MuMfunction
 				' The content and attributes are read first because RemoveAll clears both. The
 				' kept attributes are set again afterwards.
 				Source1 = knoten.InnerXml
-				Encoding1 = _XML.XML_getAttributString(knoten, "Encoding", "")
 
 				Align1 = _XML.XML_getAttributString(knoten, "align", "")
 				Border1 = _XML.XML_getAttributString(knoten, "border", "")
@@ -217,7 +212,6 @@ Public Class MuMfunction
 				Width1 = _XML.XML_getAttributString(knoten, "width", "")
 
 				NAME1 = _XML.XML_getAttributString(knoten, "Name", "")
-				ID1 = _XML.XML_getAttributString(knoten, "ID", "")
 
 				' Example: nFile "C:\T\img42_", third image, Type "image/png" gives
 				' "C:\T\img42_003.png".

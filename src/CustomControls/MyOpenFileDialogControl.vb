@@ -378,23 +378,23 @@ Public Class MyOpenFileDialogControl
                 ' The label order does not follow the slot order. Label103 shows slot 1, Label104
                 ' shows the structure in slot 29, Label112 shows the text count in slot 19, and
                 ' Label121 to Label123 show slots 0, 6 and 7.
-                Label101.Text = CType(AVAattribute(2).ToString & "                    ", String)
-                Label102.Text = CType(AVAattribute(3).ToString & "                    ", String)
-                Label103.Text = CType(AVAattribute(1).ToString & "                    ", String)
-                Label104.Text = CType(AVAattribute(29).ToString & "                    ", String)
-                Label105.Text = CType(AVAattribute(4).ToString & "                    ", String)
-                Label106.Text = CType(AVAattribute(5).ToString & "                    ", String)
-                Label107.Text = CType(AVAattribute(17).ToString & "                    ", String)
-                Label108.Text = CType(AVAattribute(8).ToString & "                    ", String)
-                Label109.Text = CType(AVAattribute(9).ToString & "                    ", String)
+                Label101.Text = AVAattribute(2) & "                    "
+                Label102.Text = AVAattribute(3) & "                    "
+                Label103.Text = AVAattribute(1) & "                    "
+                Label104.Text = AVAattribute(29) & "                    "
+                Label105.Text = AVAattribute(4) & "                    "
+                Label106.Text = AVAattribute(5) & "                    "
+                Label107.Text = AVAattribute(17) & "                    "
+                Label108.Text = AVAattribute(8) & "                    "
+                Label109.Text = AVAattribute(9) & "                    "
                 ' "#,##0" groups digits in the current culture. 1234 shows as "1,234", or as
                 ' "1.234" under German settings.
                 Label110.Text = Format(CInt(AVAattribute(20).ToString), "#,##0") & "                    "
                 Label111.Text = Format(CInt(AVAattribute(21).ToString), "#,##0") & "                    "
                 Label112.Text = Format(CInt(AVAattribute(19).ToString), "#,##0") & "                    "
-                Label121.Text = CType(AVAattribute(0).ToString & "                    ", String)
-                Label122.Text = CType(AVAattribute(6).ToString & "                    ", String)
-                Label123.Text = CType(AVAattribute(7).ToString & "                    ", String)
+                Label121.Text = AVAattribute(0) & "                    "
+                Label122.Text = AVAattribute(6) & "                    "
+                Label123.Text = AVAattribute(7) & "                    "
                 FileDlgEnableOkBtn = True
                 Me.Refresh()
             Else
@@ -449,21 +449,21 @@ Public Class MyOpenFileDialogControl
                 Label0.Text = UCase(LanguageAttrib(17))
                 Label0.ForeColor = Color.Black
 
-                Label101.Text = CType(AVAattribute(2).ToString & "                    ", String)
-                Label102.Text = CType(AVAattribute(3).ToString & "                    ", String)
-                Label103.Text = CType(AVAattribute(1).ToString & "                    ", String)
-                Label104.Text = CType(AVAattribute(29).ToString & "                    ", String)
-                Label105.Text = CType(AVAattribute(4).ToString & "                    ", String)
-                Label106.Text = CType(AVAattribute(5).ToString & "                    ", String)
-                Label107.Text = CType(AVAattribute(17).ToString & "                    ", String)
-                Label108.Text = CType(AVAattribute(8).ToString & "                    ", String)
-                Label109.Text = CType(AVAattribute(9).ToString & "                    ", String)
+                Label101.Text = AVAattribute(2) & "                    "
+                Label102.Text = AVAattribute(3) & "                    "
+                Label103.Text = AVAattribute(1) & "                    "
+                Label104.Text = AVAattribute(29) & "                    "
+                Label105.Text = AVAattribute(4) & "                    "
+                Label106.Text = AVAattribute(5) & "                    "
+                Label107.Text = AVAattribute(17) & "                    "
+                Label108.Text = AVAattribute(8) & "                    "
+                Label109.Text = AVAattribute(9) & "                    "
                 Label110.Text = Format(CInt(AVAattribute(20).ToString), "#,##0") & "                    "
                 Label111.Text = Format(CInt(AVAattribute(21).ToString), "#,##0") & "                    "
                 Label112.Text = Format(CInt(AVAattribute(19).ToString), "#,##0") & "                    "
-                Label121.Text = CType(AVAattribute(0).ToString & "                    ", String)
-                Label122.Text = CType(AVAattribute(6).ToString & "                    ", String)
-                Label123.Text = CType(AVAattribute(7).ToString & "                    ", String)
+                Label121.Text = AVAattribute(0) & "                    "
+                Label122.Text = AVAattribute(6) & "                    "
+                Label123.Text = AVAattribute(7) & "                    "
                 FileDlgEnableOkBtn = True
                 Me.Refresh()
             Else
@@ -539,7 +539,7 @@ Public Class MyOpenFileDialogControl
             Dim mTime As String = _XML.XML_getValueString(nDoc, "GAEB\GAEBInfo\Time", _XML.XML_Attribut.InnerText, "")
             ' Date and time are joined with three spaces only when both exist. The ÖNORM reader
             ' uses the same gap.
-            If AVAattribute(17) <> "" AndAlso mTime <> "" Then AVAattribute(17) = AVAattribute(17) + "   " + _XML.XML_getValueString(nDoc, "GAEB\GAEBInfo\Time", _XML.XML_Attribut.InnerText, "")
+            If AVAattribute(17) <> "" AndAlso mTime <> "" Then AVAattribute(17) = AVAattribute(17) + "   " + mTime
 
             AVAattribute(18) = "0" ' Anzahl Knoten
             AVAattribute(19) = "0" ' Anzahl Text
@@ -559,10 +559,7 @@ Public Class MyOpenFileDialogControl
                     AVAattribute(28) = (CLng(AVAattribute(28)) + 1).ToString
                     Dim mZeichen As String = ""
                     Dim mType As String = _XML.XML_getValueString(mOrdner, "Type", _XML.XML_Attribut.InnerText, "")
-                    Dim mText As String = _XML.XML_getValueString(mOrdner, "LblBoQBkdn", _XML.XML_Attribut.InnerText, "")
                     Dim mLength As String = _XML.XML_getValueString(mOrdner, "Length", _XML.XML_Attribut.InnerText, "0")
-                    Dim mNum As String = _XML.XML_getValueString(mOrdner, "Num", _XML.XML_Attribut.InnerText, "")
-                    Dim mAlignment As String = _XML.XML_getValueString(mOrdner, "Alignment", _XML.XML_Attribut.InnerText, "")
 
                     If mType.ToLower = "Lot".ToLower Then
                         mZeichen = AVAattribute(28)
