@@ -157,19 +157,19 @@ Partial Friend Class FormImport
             Info.Tag = LanguageAttribute(78).ToString : Info.Text = Info.Tag.ToString + " ..." : Info.Refresh()
 
             Select Case GAEBeinlesen(Folder_Temp + "\GAEBread.xml")
-                Case -4 'Feher'
+                Case -4 'Fehler'
                     GAEB2Datatable = -7
                     Exit Function
-                Case -3 'Feher'
+                Case -3 'Fehler'
                     GAEB2Datatable = -6
                     Exit Function
-                Case -2 'Feher'
+                Case -2 'Fehler'
                     GAEB2Datatable = -5
                     Exit Function
-                Case -1 'Feher'
+                Case -1 'Fehler'
                     GAEB2Datatable = -4
                     Exit Function
-                Case 0 'Feher'
+                Case 0 'Fehler'
                     GAEB2Datatable = -3
                     Exit Function
                 Case Else

@@ -29,9 +29,6 @@ Partial Friend Class FormImport
     Dim AVAattribute(51) As String
     Dim AVAdb As New DataTable
 
-    Dim KnotenAnzMainGroup, KnotenAnzGroup, KnotenAnzElement, KnotenAnzSub, KnotenAnzComponent As Long
-    Dim KnotenAktMainGroup, KnotenAktGroup, KnotenAktElement, KnotenAktSub, KnotenAktComponent As Long
-
     Dim AVAtrennerNormal As String = "."
     Dim AVAtrennerIndex As String = "_"
     Dim AVAfillNull As String = "0"

@@ -639,21 +639,11 @@ Public Class MyOpenFileDialogControl
     Private KnotenAnzTitel As Long
     Private KnotenAnzPos As Long
     Private KnotenAnzMenge As Long
-    Private KnotenAnzMainGroup As Long
-    Private KnotenAnzGroup As Long
-    Private KnotenAnzElement As Long
-    Private KnotenAnzSub As Long
-    Private KnotenAnzComponent As Long
     Private KnotenAkt As Long
     Private KnotenAktText As Long
     Private KnotenAktTitel As Long
     Private KnotenAktPos As Long
     Private KnotenAktMenge As Long
-    Private KnotenAktMainGroup As Long
-    Private KnotenAktGroup As Long
-    Private KnotenAktElement As Long
-    Private KnotenAktSub As Long
-    Private KnotenAktComponent As Long
 
     Private AVAstruktur As Array
     ''' <summary>
