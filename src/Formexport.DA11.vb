@@ -15,7 +15,7 @@ Partial Friend Class Formexport
         Dim AnzPos As Integer = 0
         ' A statement that throws ends the export at eFehler below.
         On Error GoTo eFehler
-        Dim drs As DataRow, drsa As DataRow(), AVA As String, ZeilenText As String = "", AnzString As String, AVATitel As String, Gruppe As String, Kapitelnr As String
+        Dim drs As DataRow, drsa As DataRow(), MengeText As String, ZeilenText As String = "", AnzString As String, AVATitel As String
         Dim Kapiteltext As String, IDKurz As String
         Dim lastPosItem As String = ""
         Dim cb As CheckBox
@@ -29,10 +29,8 @@ Partial Friend Class Formexport
         drskchecks = Nothing
         Anzi = 0
         AnzString = ""
-        AVA = ""
+        MengeText = ""
         AVATitel = ""
-        Gruppe = ""
-        Kapitelnr = ""
         Kapiteltext = ""
         IDKurz = ""
         expIndex = -1 'kein GAEB-Feld im Grid markiert
@@ -128,7 +126,7 @@ Partial Friend Class Formexport
                     'ZS:Zwischensummen Kennung 1 = wenn Position endsumme<>0 wird eine Bedingungsnummer mit der Endsumme übergeben (Untersumme)
                     '                          0 = wenn Endsumme = 0 dann wird 0 an Bedingungsnummer übergeben
                     If drs("Qnt") = 0 Then '45-47
-                        AVA = "0"
+                        MengeText = "0"
                     Else
                         'Neu 10.12.2008
                         ' 3 decimal in format, else round --> wrong endsumme
@@ -136,14 +134,14 @@ Partial Friend Class Formexport
                             ' The format gives three decimals and no grouping. For example, 1234.5
                             ' becomes "1234,500" on a culture with a comma separator, and
                             ' replacing NumbDecimalSep turns that into "1234.500".
-                            AVA = Replace(Format(drs("Qnt"), "###0.000").ToString, NumbDecimalSep, ".", 1, -1, vbTextCompare) '45-50
+                            MengeText = Replace(Format(drs("Qnt"), "###0.000").ToString, NumbDecimalSep, ".", 1, -1, vbTextCompare) '45-50
                         Else
-                            AVA = Format(drs("Qnt"), "###0.000").ToString '45-50
+                            MengeText = Format(drs("Qnt"), "###0.000").ToString '45-50
                         End If
                     End If
                     ' The quantity plus "=" fills 38 columns. For example, "12.500" takes 7
                     ' columns with the "=" and is followed by 31 spaces.
-                    AnzString += AVA & "=" & New String(Chr(32), 37 - AVA.Length) '44-50
+                    AnzString += MengeText & "=" & New String(Chr(32), 37 - MengeText.Length) '44-50
                     'Blattnummern 51-55
                     If lastPosItem = "" Or lastPosItem.Trim = ZeilenText.Trim Then
                         AnzString += GAEB_BlattNr(0)
@@ -309,17 +307,17 @@ Partial Friend Class Formexport
                         'ZS:Zwischensummen Kennung 1 = wenn Position endsumme<>0 wird eine Bedingungsnummer mit der Endsumme übergeben (Untersumme)
                         '                          0 = wenn Endsumme = 0 dann wird 0 an Bedingungsnummer übergeben
                         If drscheck("Qnt") = 0 Then '45-47
-                            AVA = "0"
+                            MengeText = "0"
                         Else
                             'Neu 10.12.2008
                             ' 3 decimal in format, else round --> wrong endsumme
                             If L116.Checked Then
-                                AVA = Replace(Format(drscheck("Qnt"), "###0.000").ToString, NumbDecimalSep, ".", 1, -1, vbTextCompare) '45-50
+                                MengeText = Replace(Format(drscheck("Qnt"), "###0.000").ToString, NumbDecimalSep, ".", 1, -1, vbTextCompare) '45-50
                             Else
-                                AVA = Format(drscheck("Qnt"), "###0.000").ToString '45-50
+                                MengeText = Format(drscheck("Qnt"), "###0.000").ToString '45-50
                             End If
                         End If
-                        AnzString += AVA & "=" & New String(Chr(32), 37 - AVA.Length) '44-50
+                        AnzString += MengeText & "=" & New String(Chr(32), 37 - MengeText.Length) '44-50
                         'Blattnummern 51-55
                         If lastPosItem = "" Or lastPosItem.Trim = ZeilenText.Trim Then
                             AnzString += GAEB_BlattNr(0)

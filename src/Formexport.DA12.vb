@@ -60,7 +60,7 @@ Partial Friend Class Formexport
 
         Dim r As DataRow = Nothing
         Dim rows() As DataRow = Nothing
-        Dim rSumme As DataRow = Nothing
+        Dim rDetail As DataRow = Nothing
         Dim rows0() As DataRow = Nothing
 
         ' Only Item rows are taken, and they are written in ID order.
@@ -171,7 +171,7 @@ Partial Friend Class Formexport
                         rows0 = dt.Select("[ItemGID] = '" & r.Item("ObjGID") & "' and Structure=3")
                     End If
                     txtZeile1 = GAEB_PosString(r.Item("Code").ToString.Trim, 14)
-                    For Each rSumme In rows0
+                    For Each rDetail In rows0
                         'RECHENEINHEITSuche
                         For f = 103 To expFieldMax + 100
                             Dim myCB As CheckBox = TryCast(pan_GAEB.Controls("L" & f), CheckBox)
@@ -184,7 +184,7 @@ Partial Friend Class Formexport
                                     ElseIf f = 104 Then
                                         s3 = GAEB_InfoZeile(ProjectTitle, 70, f)
                                     Else
-                                        s3 = GAEB_InfoZeile(rSumme.Item(expFields(f - 100)).ToString, 70, f)
+                                        s3 = GAEB_InfoZeile(rDetail.Item(expFields(f - 100)).ToString, 70, f)
                                     End If
                                 Else
                                     If f = 103 Then
@@ -192,7 +192,7 @@ Partial Friend Class Formexport
                                     ElseIf f = 104 Then
                                         s3 = GAEB_InfoZeile(myTB.Text & ProjectTitle, 70, f)
                                     Else
-                                        s3 = GAEB_InfoZeile(myTB.Text & rSumme.Item(expFields(f - 100)).ToString, 70, f)
+                                        s3 = GAEB_InfoZeile(myTB.Text & rDetail.Item(expFields(f - 100)).ToString, 70, f)
                                     End If
                                 End If
 
@@ -239,11 +239,11 @@ Partial Friend Class Formexport
                         ' L111 and L114 both write the first 12 characters of field expFields(0)
                         ' from the detail row.
                         If L111.Checked Then
-                            s4 = Strings.Left(rSumme.Item(expFields(0)).ToString, 12)   'digit 16-27 Name Varianten-Menge
+                            s4 = Strings.Left(rDetail.Item(expFields(0)).ToString, 12)   'digit 16-27 Name Varianten-Menge
                             s4 &= New String(" ", 12 - s4.Length)
                             strg &= s4
                         ElseIf L114.Checked Then
-                            s4 = Strings.Left(rSumme.Item(expFields(0)).ToString, 12)   'digit 16-27 Name Varianten-Menge
+                            s4 = Strings.Left(rDetail.Item(expFields(0)).ToString, 12)   'digit 16-27 Name Varianten-Menge
                             s4 &= New String(" ", 12 - s4.Length)
                             strg &= s4
                         Else
@@ -253,9 +253,9 @@ Partial Friend Class Formexport
                         strg &= New String(" ", 12)                             'digit 29-40 Bemerkung Preisstelle
                         strg &= "091"                                           'digit 41-43 Leistungsnachweistexte
                         If L116.Checked Then
-                            s = Replace(Format(rSumme.Item("Qnt"), "###0.000").ToString, NumbDecimalSep, ".", 1, -1, CompareMethod.Text)
+                            s = Replace(Format(rDetail.Item("Qnt"), "###0.000").ToString, NumbDecimalSep, ".", 1, -1, CompareMethod.Text)
                         Else
-                            s = Format(rSumme.Item("Qnt"), "###0.000").ToString
+                            s = Format(rDetail.Item("Qnt"), "###0.000").ToString
                         End If
                         strg &= s & "=" & New String(" ", 12 - s.Length)        'digit 44-55 Vorkommastellen
                         strg &= New String(" ", 13)                             'digit 56-68 Nachkommastellen 
