@@ -331,7 +331,7 @@ Partial Friend Class FormImport
     'liefert die kompletter Eltern OZ bis zum Root ( Gliederungstief )
 
     Dim parentOZ As String                        ' node - oz
-    Dim parentNode As XmlNode                      ' parent - node
+    Dim parentNode As XmlNode                     ' parent - node
 
     Try
       parentOZ = ""
